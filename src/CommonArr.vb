@@ -1,5 +1,5 @@
 Module CommonArr
-    Sub AddBool(ByVal List() As Boolean, ByVal Flg As Boolean)
+    Sub AddBool(ByRef List() As Boolean, ByVal Flg As Boolean)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
@@ -11,7 +11,7 @@ ErrorHandler:
         ReDim List(0)
         List(0) = Flg
     End Sub
-    Sub AddByt(ByVal List() As Byte, ByVal Num As Byte)
+    Sub AddByt(ByRef List() As Byte, ByVal Num As Byte)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
@@ -41,7 +41,7 @@ ErrorHandler:
         End If
         List(UBound(List)) = Num
     End Sub
-    Sub AddSng(ByVal List() As Single, ByVal Num As Single)
+    Sub AddSng(ByRef List() As Single, ByVal Num As Single)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
@@ -53,7 +53,7 @@ ErrorHandler:
         ReDim List(0)
         List(0) = Num
     End Sub
-    Sub AddDbl(ByVal List() As Double, ByVal Num As Double)
+    Sub AddDbl(ByRef List() As Double, ByVal Num As Double)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
@@ -65,7 +65,7 @@ ErrorHandler:
         ReDim List(0)
         List(0) = Num
     End Sub
-    Sub AddDate(ByVal List() As Date, ByVal Dat As Date)
+    Sub AddDate(ByRef List() As Date, ByVal Dat As Date)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
@@ -118,7 +118,7 @@ ErrorHandler:
 
     End Sub
 
-    Sub AddIntUnique(ByVal List() As Integer, ByVal Num As Integer)
+    Sub AddIntUnique(ByRef List() As Integer, ByVal Num As Integer)
         If IsNothing(List) Then
             AddInt(List, Num)
         Else
@@ -131,7 +131,7 @@ ErrorHandler:
             If L = UBound(List) + 1 Then AddInt(List, Num)
         End If
     End Sub
-    Sub AddLngUnique(ByVal List() As Int64, ByVal Num As Int64)
+    Sub AddLngUnique(ByRef List() As Int64, ByVal Num As Int64)
         If IsNothing(List) Then
             AddLng(List, Num)
         Else
@@ -143,13 +143,13 @@ ErrorHandler:
         End If
     End Sub
 
-    Sub InsBool(ByVal List() As Boolean, ByVal Flg As Boolean, Optional ByVal Pos As Integer = 0)
+    Sub InsBool(ByRef List() As Boolean, ByVal Flg As Boolean, Optional ByVal Pos As Integer = 0)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
         On Error GoTo 0
         ' A Pos past the end is clamped so that the value is appended.
-        If UBound(List) < Pos Then Pos = UBound(List) + 1
+        If UBound(List) < Pos Then Pos = UBound(List)
         ' The shift runs from the end downward, so each element moves before its slot is
         ' overwritten.
         For ii As Integer = UBound(List) To Pos + 1 Step -1
@@ -162,12 +162,12 @@ ErrorHandler:
         ReDim List(0)
         List(0) = Flg
     End Sub
-    Sub InsInt(ByVal List() As Integer, ByVal St As Integer, Optional ByVal Pos As Integer = 0)
+    Sub InsInt(ByRef List() As Integer, ByVal St As Integer, Optional ByVal Pos As Integer = 0)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
         On Error GoTo 0
-        If UBound(List) < Pos Then Pos = UBound(List) + 1
+        If UBound(List) < Pos Then Pos = UBound(List)
         For ii As Integer = UBound(List) To Pos + 1 Step -1
             List(ii) = List(ii - 1)
         Next
@@ -178,12 +178,12 @@ ErrorHandler:
         ReDim List(0)
         List(0) = St
     End Sub
-    Sub InsLng(ByVal List() As Int64, ByVal Num As Int64, Optional ByVal Pos As Integer = 0)
+    Sub InsLng(ByRef List() As Int64, ByVal Num As Int64, Optional ByVal Pos As Integer = 0)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
         On Error GoTo 0
-        If UBound(List) < Pos Then Pos = UBound(List) + 1
+        If UBound(List) < Pos Then Pos = UBound(List)
         For ii As Integer = UBound(List) To Pos + 1 Step -1
             List(ii) = List(ii - 1)
         Next
@@ -194,12 +194,12 @@ ErrorHandler:
         ReDim List(0)
         List(0) = Num
     End Sub
-    Sub InsStr(ByVal List() As String, ByVal St As String, Optional ByVal Pos As Integer = 0)
+    Sub InsStr(ByRef List() As String, ByVal St As String, Optional ByVal Pos As Integer = 0)
 
         On Error GoTo ErrorHandler
         ReDim Preserve List(UBound(List) + 1)
         On Error GoTo 0
-        If UBound(List) < Pos Then Pos = UBound(List) + 1
+        If UBound(List) < Pos Then Pos = UBound(List)
         For ii As Integer = UBound(List) To Pos + 1 Step -1
             List(ii) = List(ii - 1)
         Next
@@ -220,7 +220,7 @@ ErrorHandler:
         ClipStr = Result
     End Function
 
-    Sub DelBool(ByVal List() As Boolean, ByVal Num As Integer)
+    Sub DelBool(ByRef List() As Boolean, ByVal Num As Integer)
         ' A list of one element becomes Nothing whatever Num is.
         If UBound(List) <= 0 Then
             List = Nothing
@@ -231,7 +231,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelInt(ByVal List() As Integer, ByVal Num As Integer)
+    Sub DelInt(ByRef List() As Integer, ByVal Num As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -241,7 +241,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelIntContent(ByVal List() As Integer, ByVal Con As Integer, Optional ByVal FlgAll As Boolean = False)
+    Sub DelIntContent(ByRef List() As Integer, ByVal Con As Integer, Optional ByVal FlgAll As Boolean = False)
         Do
             Dim pos As Integer = -1
             For ii As Integer = 0 To UBound(List)
@@ -266,7 +266,7 @@ ErrorHandler:
             If FlgAll = False Then Exit Do
         Loop
     End Sub
-    Sub DelIntRange(ByVal List() As Integer, ByVal Start As Integer, ByVal Final As Integer)
+    Sub DelIntRange(ByRef List() As Integer, ByVal Start As Integer, ByVal Final As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -279,7 +279,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - (Final - Start + 1))
         End If
     End Sub
-    Sub DelLng(ByVal List() As Int64, ByVal Num As Integer)
+    Sub DelLng(ByRef List() As Int64, ByVal Num As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -289,7 +289,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelLngContent(ByVal List() As Int64, ByVal Con As Int64, Optional ByVal FlgAll As Boolean = False)
+    Sub DelLngContent(ByRef List() As Int64, ByVal Con As Int64, Optional ByVal FlgAll As Boolean = False)
         Do
             Dim pos As Integer = -1
             For ii As Integer = 0 To UBound(List)
@@ -310,7 +310,7 @@ ErrorHandler:
             If FlgAll = False Then Exit Do
         Loop
     End Sub
-    Sub DelSng(ByVal List() As Single, ByVal Num As Integer)
+    Sub DelSng(ByRef List() As Single, ByVal Num As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -320,7 +320,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelDbl(ByVal List() As Double, ByVal Num As Integer)
+    Sub DelDbl(ByRef List() As Double, ByVal Num As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -330,7 +330,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelStr(ByVal List() As String, ByVal Num As Integer)
+    Sub DelStr(ByRef List() As String, ByVal Num As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -340,7 +340,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - 1)
         End If
     End Sub
-    Sub DelStrRange(ByVal List() As String, ByVal Start As Integer, ByVal Final As Integer)
+    Sub DelStrRange(ByRef List() As String, ByVal Start As Integer, ByVal Final As Integer)
         If UBound(List) <= 0 Then
             List = Nothing
         Else
@@ -350,7 +350,7 @@ ErrorHandler:
             ReDim Preserve List(UBound(List) - (Final - Start + 1))
         End If
     End Sub
-    Sub DelStrContent(ByVal List() As String, ByVal St As String, Optional ByVal FlgAll As Boolean = False)
+    Sub DelStrContent(ByRef List() As String, ByVal St As String, Optional ByVal FlgAll As Boolean = False)
         Do
             Dim pos As Integer = -1
             For ii As Integer = 0 To UBound(List)

@@ -226,28 +226,35 @@ Friend Module CommonMath
         ' Recursive calls pass True, so the bracketing pass is skipped for them.
         If FlgRef = False Then
             '部分最適化( ^ )
-            For Index = 0 To UBound(Cal) - 1
+            ' Cluc_Sub adds tokens, so each pass reads the list's current length.
+            Index = 0
+            Do While Index < UBound(Cal)
                 If Cal(Index) = "^" Then
                     Cluc_Sub(Cal, Index)
                     ' Cluc_Sub inserts "(" before the operator, which moves the operator one
                     ' place right. This skip keeps the loop from wrapping it again.
                     Index += 1
                 End If
-            Next
+                Index += 1
+            Loop
 
             '部分最適化( * , / )
-            For Index = 0 To UBound(Cal) - 1
+            Index = 0
+            Do While Index < UBound(Cal)
                 If Cal(Index) = "*" Or Cal(Index) = "/" Then
                     Cluc_Sub(Cal, Index)
                     Index += 1
                 End If
-            Next
+                Index += 1
+            Loop
         End If
 
         ' "End" marks the end of the tokens, and the bracket scan treats it like a closing
         ' bracket.
         AddStr(Cal, "End")
-        For Index = 0 To UBound(Cal)
+        ' Folding a bracket shortens the list, so each pass reads its current length.
+        Index = 0
+        Do While Index <= UBound(Cal)
             If IsNumeric(Cal(Index)) Then
                 If Index <> 0 Then
                     Select Case Cal(Index - 1)
@@ -289,7 +296,8 @@ Friend Module CommonMath
                 ' number, which is combined with the operator before it.
                 Index -= 1
             End If
-        Next
+            Index += 1
+        Loop
         Return Result
 
     End Function

@@ -371,8 +371,6 @@ Module CommonStr
                 End If
                 If n = 0 Then
                     Ofst = Len(Txt) - Ofst + 1 : Exit Do
-                Else
-                    Ofst = Ofst + 1
                 End If
             Loop
         End If

@@ -1,0 +1,25 @@
+Public Class CommonSortTests
+
+    ' Job 13: index sorts; numeric ties keep their order, string ties come out reversed.
+    <Fact>
+    Public Sub SortsIndexes()
+        Dim UP = CommonSort.EnumSortDirection.UP, DN = CommonSort.EnumSortDirection.DOWN
+        Assert.Equal(New Integer() {1, 2, 0}, CommonSort.Get_SortInteger({30, 10, 20}, UP))
+        Assert.Equal(New Integer() {0, 2, 1}, CommonSort.Get_SortInteger({30, 10, 20}, DN))
+        Assert.Equal(New Integer() {1, 0, 2}, CommonSort.Get_SortLong({5L, 1L, 5L}, UP))
+        Assert.Equal(New Integer() {0, 2, 1}, CommonSort.Get_SortLong({5L, 1L, 5L}, DN))
+        Assert.Equal(New Integer() {2, 0, 1}, CommonSort.Get_SortDouble({0.5, 2.0, -1.0}, UP))
+        Assert.Equal(New Integer() {1, 0, 2}, CommonSort.Get_SortDouble({0.5, 2.0, -1.0}, DN))
+        Assert.Equal(New Integer() {2, 0, 1}, CommonSort.Get_SortString({"b", "c", "b"}, UP))
+        Assert.Equal(New Integer() {1, 2, 0}, CommonSort.Get_SortString({"b", "c", "b"}, DN))
+        Assert.Null(CommonSort.Get_SortInteger(Nothing, UP))
+    End Sub
+
+    ' Job 14
+    <Fact>
+    Public Sub SortsStrings()
+        Assert.Equal(New String() {"a", "b", "c"}, CommonSort.Sort_String({"b", "c", "a"}, CommonSort.EnumSortDirection.UP))
+        Assert.Equal(New String() {"c", "b", "a"}, CommonSort.Sort_String({"b", "c", "a"}, CommonSort.EnumSortDirection.DOWN))
+    End Sub
+
+End Class

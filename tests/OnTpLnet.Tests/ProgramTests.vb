@@ -1,0 +1,13 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Public Class ProgramTests
+
+    ' Job 0: FormMain loads and hands itself to CommonFile as the owner window.
+    <Fact>
+    Public Sub FormMainHandsItselfToCommonFile()
+        Dim F As FormMain = Global.OnTpLnet.My.MyProject.Forms.FormMain
+        F.Show()
+        Assert.Same(F, CommonFile.Object_Renamed)
+    End Sub
+
+End Class
