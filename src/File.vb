@@ -543,7 +543,7 @@ Public Function File_OpenReadBinary( _
 	' The array is sized to the file length so FileGet reads the whole file. An empty file gives
 	' ReDim ret(-1), a zero-length array.
 	ReDim Preserve ret((LOF(wHandle) - 1))
-	FileGet(wHandle, ret, , True)
+	FileGet(wHandle, ret)
 	FileClose(wHandle)
 	Return ret
 
