@@ -170,12 +170,14 @@ NextFor:
             For i = 0 To UBound(B)
                 Typ(i) = System.IO.Path.GetExtension(B(i))
             Next i
-            ' TA(i) is used as the output position of B(i) in Sln.
+            ' TA(i) is the index in B of the i-th link in extension order. Sln may be B itself, so it
+            ' gets an array of its own first.
             TA = CommonSort.Get_SortString(Typ, _
                 IIf((FlgLnk And EnumWebLinkAbstract.SORT_DOWN) = EnumWebLinkAbstract.SORT_DOWN, _
                     CommonSort.EnumSortDirection.DOWN, CommonSort.EnumSortDirection.UP))
+            ReDim Sln(UBound(B))
             For i = 0 To UBound(B)
-                Sln(TA(i)) = B(i)
+                Sln(i) = B(TA(i))
             Next i
         End If
 
@@ -312,11 +314,11 @@ ExceptionProc:
 
         CTg = 0
         Do
+            ' The nearer of "<Tag " and "<Tag>" is the next element.
             SP = InStr(Ofs, Xml, "<" & Tag & " ")
-            If SP = 0 Then
-                SP = InStr(Ofs, Xml, "<" & Tag & ">")
-                If SP = 0 Then Return ""
-            End If
+            Fp = InStr(Ofs, Xml, "<" & Tag & ">")
+            If SP = 0 Or (Fp <> 0 And Fp < SP) Then SP = Fp
+            If SP = 0 Then Return ""
             Fp = InStr(SP, Xml, ">")
             ' Skips "<", the tag name and the following space or ">". For "<Tag>" the ">" lies
             ' before the new SP, so there is no attribute text.
