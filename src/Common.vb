@@ -25,7 +25,8 @@ Module Common
     End Function
 
     ''' <summary>
-    ''' Splits Txt, from position Start, at each of the single characters of Delimiters.
+    ''' Splits Txt, from position Start, at each of the single characters of Delimiters; the text
+    ''' before Start begins the first token.
     ''' FlgDlm: every delimiter is a token of its own. FlgNul: no empty tokens.
     ''' Lump_A to Lump_B marks a span that stays inside one token, marks included; lump marks that
     ''' are delimiters split as delimiters. Flg2 and Flg4 are False at every call and do nothing.
@@ -34,7 +35,7 @@ Module Common
             ByVal FlgDlm As Boolean, ByVal Flg2 As Boolean, ByVal FlgNul As Boolean, ByVal Flg4 As Boolean, _
             ByVal Lump_A As String, ByVal Lump_B As String, ByVal Start As Integer) As String()
         Dim Result() As String = {}
-        Dim Token As String = ""
+        Dim Token As String = Left(Txt, Start - 1)
         Dim FlgLump As Boolean = False
         Dim C As String
         For ii As Integer = Start To Len(Txt)

@@ -26,7 +26,7 @@ Friend Module CommonMath
     ''' </summary>
     Public Function Compare(ByVal Alg As String) As Boolean
         ' CompareErrorCheck shows a message box by default before returning False.
-        If CompareErrorCheck(Alg) = False Then Stop
+        If CompareErrorCheck(Alg) = False Then Return False
         Return Compare_NoErrorCheck(Alg)
     End Function
 
@@ -48,10 +48,9 @@ Friend Module CommonMath
             Alg = Replace(Alg, "F&F", "F")
 
             Alg = Replace(Alg, "T&T", "T")
-            Alg = Replace(Alg, "T|T", "T")
-            Alg = Replace(Alg, "T|F", "T")
-            Alg = Replace(Alg, "F|T", "T")
-            Alg = Replace(Alg, "F|F", "F")
+            ' A "|" rule applies only where neither side touches an "&".
+            Alg = Regex.Replace(Alg, "(?<!&)(T\|[TF]|F\|T)(?!&)", "T")
+            Alg = Regex.Replace(Alg, "(?<!&)F\|F(?!&)", "F")
 
             Alg = Replace(Alg, "(T)", "T")
             Alg = Replace(Alg, "(F)", "F")

@@ -170,7 +170,7 @@ Friend Module CommonSort
         If Dir = EnumSortDirection.UP Then
             N = 0
             For i = 0 To UBound(List)
-                MixOrMax = "黑黑黑黑黑黑黑黑黑黑黑黑黑黑黑黑"
+                MixOrMax = List(Array.IndexOf(UsedIndex, False))
                 For j = 0 To UBound(List)
                     ' Unlike the numeric versions, <= lets the last of equal strings win, so ties
                     ' come out in reverse index order.

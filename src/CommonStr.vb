@@ -67,7 +67,7 @@ Module CommonStr
             If A <> 0 And E <> 0 And A < E Then St = StrCut(St, A, E + 1)
             If FlgOsd = True Then
                 If A = 0 And E <> 0 Or (A <> 0 And E <> 0 And E < A) Then St = StrCut(St, 1, E + 1) : Remain = Remain + 1
-                If A <> 0 And E = 0 Or (A <> 0 And E <> 0 And E < A) Then St = StrCut(St, A) : Remain = Remain - 1
+                If A <> 0 And E = 0 Then St = StrCut(St, A) : Remain = Remain - 1
             ElseIf Not (A <> 0 And E <> 0 And A < E) Then
                 '対にならないコメント記号は残す
                 Exit Do
@@ -129,7 +129,7 @@ Module CommonStr
                     Exit Do
                 Else
                     If n <> Num And Num <> -1 Then
-                        StrExcludeEnclose = StrExcludeEnclose + Mid(St, Ofst, E - Ofst + 1)
+                        StrExcludeEnclose = StrExcludeEnclose + Mid(St, Ofst, E - Ofst + Bmlen)
                     Else
                         StrExcludeEnclose = StrExcludeEnclose + Mid(St, Ofst, P - Ofst)
                     End If
@@ -500,9 +500,9 @@ oferror:
         End If
 
         If MesFinal = "" Then
-            A = Len(Txt) - 1
+            A = Len(Txt) + 1
         Else
-            A = InStr(s + 1, Txt, MesFinal)
+            A = InStr(s, Txt, MesFinal)
             If A = 0 Then MidToken = "" : Exit Function
         End If
         R = Mid(Txt, s, A - s)
@@ -547,7 +547,7 @@ oferror:
            R = EnumMojiType.HALF_ALPHABET_CAPITAL
        ElseIf (U >= &H61 AndAlso U <= &H7A) Then
            R = EnumMojiType.HALF_ALPHABET_SMALL
-       ElseIf (U >= &HA6 AndAlso U <= &HDF) Then
+       ElseIf (U >= &HFF66 AndAlso U <= &HFF9D) Then
            R = EnumMojiType.HALF_KATAKANA
        ElseIf (U >= &H20 AndAlso U <= &HFF) Then
            R = EnumMojiType.HALF_OTHER
@@ -592,7 +592,7 @@ oferror:
         If MesFinal = "" Then
             B = Len(Txt) + 1
         Else
-            B = InStr(C + 1, Txt, MesFinal)
+            B = InStr(Ofst + Len(MesStart), Txt, MesFinal)
             If B = 0 Then CutToken = "" : Exit Function
             B = B + CInt(IIf(FlgDel, Len(MesFinal), 0))
         End If
@@ -632,9 +632,9 @@ oferror:
         End If
 
         If MesFinal = "" Then
-            A = Len(Txt) - 1
+            A = Len(Txt) + 1
         Else
-            A = InStr(B + 1, Txt, MesFinal)
+            A = InStr(Ofst + Len(MesStart), Txt, MesFinal)
             If A = 0 Then MidTokenReplace = "" : Exit Function
             If FlgDel Then A = A + Len(MesFinal)
         End If

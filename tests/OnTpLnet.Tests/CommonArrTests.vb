@@ -118,6 +118,7 @@ Public Class CommonArrTests
         Assert.True(CommonArr.HaveStrLogic({"a", "c"}, "(a|b)&c"))
         Assert.False(CommonArr.HaveStrLogic({"b"}, "(a|b)&c"))
         Assert.False(CommonArr.HaveStrLogic(Nothing, "a"))
+        Assert.True(CommonArr.HaveStrLogic({"x"}, "x|y&z&w"))
     End Sub
 
 End Class

@@ -7,6 +7,12 @@ Public Class CommonMathTests
         Assert.False(CommonMath.Compare("T&(F|F)"))
         Assert.True(CommonMath.Compare_NoErrorCheck("T|T&F"))
         Assert.False(CommonMath.Compare_NoErrorCheck(""))
+        ' "&" binds tighter than "|".
+        Assert.True(CommonMath.Compare("F&F&F|T"))
+        Assert.True(CommonMath.Compare("T|F&(F)"))
+        ' A rejected expression gives False after its message.
+        AcceptNextDialog()
+        Assert.False(CommonMath.Compare("(T|F"))
     End Sub
 
     <Fact>
@@ -25,6 +31,7 @@ Public Class CommonMathTests
         Assert.True(CommonMath.Judge("10<=10"))
         Assert.False(CommonMath.Judge("9>=10|(2<>2)"))
         Assert.True(CommonMath.Judge("abc<abd"))
+        Assert.True(CommonMath.Judge("1<2|3>4&5>6&7>8"))
         Assert.True(CommonMath.Judges({"%n>1", "", "%n=2"}, {2, 0, 2}))
         Assert.False(CommonMath.Judges({"%n>1"}, {1}))
     End Sub

@@ -12,6 +12,7 @@ Public Class CommonSortTests
         Assert.Equal(New Integer() {1, 0, 2}, CommonSort.Get_SortDouble({0.5, 2.0, -1.0}, DN))
         Assert.Equal(New Integer() {2, 0, 1}, CommonSort.Get_SortString({"b", "c", "b"}, UP))
         Assert.Equal(New Integer() {1, 2, 0}, CommonSort.Get_SortString({"b", "c", "b"}, DN))
+        Assert.Equal(New Integer() {1, 0}, CommonSort.Get_SortString({"黒", "白"}, UP))
         Assert.Null(CommonSort.Get_SortInteger(Nothing, UP))
     End Sub
 
@@ -20,6 +21,7 @@ Public Class CommonSortTests
     Public Sub SortsStrings()
         Assert.Equal(New String() {"a", "b", "c"}, CommonSort.Sort_String({"b", "c", "a"}, CommonSort.EnumSortDirection.UP))
         Assert.Equal(New String() {"c", "b", "a"}, CommonSort.Sort_String({"b", "c", "a"}, CommonSort.EnumSortDirection.DOWN))
+        Assert.Equal(New String() {"白", "赤", "黒"}, CommonSort.Sort_String({"黒", "白", "赤"}, CommonSort.EnumSortDirection.UP))
     End Sub
 
 End Class

@@ -14,6 +14,9 @@ Public Class CommonStrTests
         Dim Remain As Long
         Assert.Equal("a ", CommonStr.StrExcludeComment("a /* b", True, True, Remain))
         Assert.Equal(-1L, Remain)
+        Remain = 0
+        CommonStr.StrExcludeComment("x */ y /* z", True, , Remain)
+        Assert.Equal(0L, Remain)
     End Sub
 
     ' Job 17
@@ -30,6 +33,8 @@ Public Class CommonStrTests
         Assert.Equal("a（b）ce", CommonStr.StrExcludeEnclose("a（b）c（d）e", , , 1))
         Assert.Equal("ace", CommonStr.StrExcludeEnclose("a（b）c（d）e"))
         Assert.Equal("a", CommonStr.StrExcludeEnclose("a[b", "[", "]"))
+        Assert.Equal("a<!--x-->bc", CommonStr.StrExcludeEnclose("a<!--x-->b<!--y-->c", "<!--", "-->", 1))
+        Assert.Equal("abd", CommonStr.StrExcludeEncloseX("ab(c)d", "(", ")", -1, 3))
         Assert.Equal("a(b)ce", CommonStr.StrExcludeEncloseX("a(b)c(d)e", "(", ")", 1, 1, "(", ")"))
         Assert.Equal("ace", CommonStr.StrExcludeEncloseX("a（b）c（d）e"))
         Assert.Equal("ac(d)e", CommonStr.StrExcludeEncloseRev("a(b)c(d)e", "(", ")", 1))
@@ -98,6 +103,19 @@ Public Class CommonStrTests
         Assert.Equal("a[X]d", CommonStr.MidTokenReplace(Ofst, "a[bc]d", "X", "[", "]"))
         Ofst = 1
         Assert.Equal("aXd", CommonStr.MidTokenReplace(Ofst, "a[bc]d", "X", "[", "]", True))
+        ' With no end marker the rest is taken; an end marker right at the start gives "".
+        Ofst = 1
+        Assert.Equal("value", CommonStr.MidToken(Ofst, "name: value", "name: "))
+        Ofst = 3
+        Assert.Equal("cdef", CommonStr.MidToken(Ofst, "abcdef"))
+        Ofst = 1
+        Assert.Equal("key=new", CommonStr.MidTokenReplace(Ofst, "key=old", "new", "="))
+        Ofst = 1
+        Assert.Equal("", CommonStr.MidToken(Ofst, "a[]b[c]", "[", "]"))
+        Ofst = 1
+        Assert.Equal("a[]b[c]", CommonStr.CutToken(Ofst, "a[]b[c]", "[", "]"))
+        Ofst = 1
+        Assert.Equal("a[X]b[c]", CommonStr.MidTokenReplace(Ofst, "a[]b[c]", "X", "[", "]"))
     End Sub
 
     ' Job 24: lines of LimitTurn characters; kinsoku characters are pulled onto the line before.
@@ -123,6 +141,9 @@ Public Class CommonStrTests
         Assert.Equal(CommonStr.EnumMojiType.HALF_ALPHABET_SMALL, CommonStr.Check_MojiType("q"))
         Assert.Equal(CommonStr.EnumMojiType.HALF_OTHER, CommonStr.Check_MojiType("!"))
         Assert.Equal(CommonStr.EnumMojiType.OTHER, CommonStr.Check_MojiType("漢"))
+        Assert.Equal(CommonStr.EnumMojiType.HALF_KATAKANA, CommonStr.Check_MojiType("ﾝ"))
+        Assert.Equal(CommonStr.EnumMojiType.HALF_OTHER, CommonStr.Check_MojiType("×"))
+        Assert.Equal("ﾃｽﾄ", CommonStr.ExtractChrType("ﾃｽﾄ123", CommonStr.EnumMojiType.HALF_KATAKANA))
         Assert.Equal("12", CommonStr.ExtractChrType("a1あ2", CommonStr.EnumMojiType.HALF_NUMBER))
         Assert.Equal(" 1 2", CommonStr.ExtractChrType("a1あ2", CommonStr.EnumMojiType.HALF_NUMBER, True))
     End Sub

@@ -7,9 +7,9 @@ Public Class CommonTests
         Assert.Equal({"a", "<", "=", "b"}, Common.Get_Token("a<=b", "<>=", True, False, True, False, "(", ")", 1))
         ' Empty tokens stay, delimiters kept.
         Assert.Equal({"", "(", "b", ")", ""}, Common.Get_Token("(b)", "()", True, False, False, False, "(", ")", 1))
-        ' Delimiters only separate; a lump stays whole; empty fields stay; Start skips.
+        ' Delimiters only separate; a lump stays whole; empty fields stay; the text before Start begins the first token.
         Assert.Equal({"a", """b,c""", "", "d"}, Common.Get_Token("a,""b,c"",,d", ",", False, False, False, False, """", """", 1))
-        Assert.Equal({"b", "c"}, Common.Get_Token("a,b,c", ",", False, False, False, False, """", """", 3))
+        Assert.Equal({"a,b", "c"}, Common.Get_Token("a,b,c", ",", False, False, False, False, """", """", 3))
         Assert.Equal({"a", "c"}, Common.Get_Token(",a,,c,", ",", False, False, True, False, """", """", 1))
     End Sub
 
