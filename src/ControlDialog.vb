@@ -86,7 +86,7 @@ Module ControlDialog
                 Else
                     Br = Common.InString(1, Tly, "href="",HREF=""", 0, -1)
                     If Not Br = 0 Then
-                        s1 = CommonStr.MidToken(1, Tly, "href=""", """")
+                        s1 = CommonStr.MidToken(1, Tly, Mid(Tly, Br, 6), """")
                         If Not s1 = "" Then
                             CommonArr.AddStr(Up, s1)
                         End If
@@ -168,10 +168,10 @@ NextFor:
         If (FlgLnk And EnumWebLinkAbstract.SORT_FILETYPE) = EnumWebLinkAbstract.SORT_FILETYPE Then
             ReDim Typ(UBound(B))
             For i = 0 To UBound(B)
-                Typ(i) = System.IO.Path.GetExtension(B(i))
+                Typ(i) = System.IO.Path.GetExtension(B(i)) & vbNullChar & B(i)
             Next i
-            ' TA(i) is the index in B of the i-th link in extension order. Sln may be B itself, so it
-            ' gets an array of its own first.
+            ' TA(i) is the index in B of the i-th link in extension order, then link order. Sln may
+            ' be B itself, so it gets an array of its own first.
             TA = CommonSort.Get_SortString(Typ, _
                 IIf((FlgLnk And EnumWebLinkAbstract.SORT_DOWN) = EnumWebLinkAbstract.SORT_DOWN, _
                     CommonSort.EnumSortDirection.DOWN, CommonSort.EnumSortDirection.UP))
@@ -218,12 +218,12 @@ ExceptionProc:
     '----Htmlの特殊文字を変換
     Public Function Convert_HTMLSpecialChar(ByVal Txt As String) As String
         Txt = Replace(Txt, "&quot;", """")
-        Txt = Replace(Txt, "&amp;", "&")
         Txt = Replace(Txt, "&lt;", "<")
         Txt = Replace(Txt, "&gt;", ">")
         Txt = Replace(Txt, "&nbsp;", " ")
         Txt = Replace(Txt, "&#39;", "'")
         Txt = Replace(Txt, "&copy;", "(C)")
+        Txt = Replace(Txt, "&amp;", "&")
 
         Return Txt
     End Function
@@ -308,7 +308,7 @@ ExceptionProc:
     Public Function Web_XmlTagGet(ByVal Xml As String, _
             ByVal Tag As String, Optional ByRef Ofs As Integer = 1, _
             Optional ByVal Idx As Integer = 0, _
-            Optional ByVal Pull As String = "") As String
+            Optional ByRef Pull As String = "") As String
         Dim CTg As Integer
         Dim SP, Fp As Integer
 

@@ -37,7 +37,11 @@ namespace Mono.WebKit
         public void Go(string url)
         {
             var address = new Uri(url);
-            LoadPage(address.IsFile ? File.ReadAllText(address.LocalPath) : new WebClient().DownloadString(address), url);
+            string html;
+            // A failed load shows the error's message as the page, as a browser shows an error page.
+            try { html = address.IsFile ? File.ReadAllText(address.LocalPath) : new WebClient().DownloadString(address); }
+            catch (System.Exception e) { html = "<body>" + e.Message + "</body>"; }
+            LoadPage(html, url);
         }
         public void Go(string url, LoadFlags flags) { Go(url); }
 

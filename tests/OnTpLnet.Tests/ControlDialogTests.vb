@@ -37,6 +37,8 @@ Public Class ControlDialogTests
         Assert.Equal({"c.css", "b.txt#top", "../up/a.html"}, ControlDialog.WebBrowser_GetLinks(Html, "[.bc]*", , ControlDialog.EnumWebLinkAbstract.SORT_NAME Or ControlDialog.EnumWebLinkAbstract.SORT_DOWN Or ControlDialog.EnumWebLinkAbstract.ONLY_UNIQUE))
         Assert.Equal({"c.css", "../up/a.html", "b.txt"}, ControlDialog.WebBrowser_GetLinks(Html, "[.bc]*", , ControlDialog.EnumWebLinkAbstract.SORT_FILETYPE Or ControlDialog.EnumWebLinkAbstract.WITHOUT_BOOKMARK Or ControlDialog.EnumWebLinkAbstract.ONLY_UNIQUE))
         Assert.Equal({"b.txt", "../up/a.html", "c.css"}, ControlDialog.WebBrowser_GetLinks(Html, "[.bc]*", , ControlDialog.EnumWebLinkAbstract.SORT_FILETYPE Or ControlDialog.EnumWebLinkAbstract.SORT_DOWN Or ControlDialog.EnumWebLinkAbstract.WITHOUT_BOOKMARK Or ControlDialog.EnumWebLinkAbstract.ONLY_UNIQUE))
+        Assert.Equal({"c.html", "d.html", "a.png", "b.png"}, ControlDialog.WebBrowser_GetLinks("<a href=""b.png"">1</a><a href=""c.html"">2</a><a href=""a.png"">3</a><a href=""d.html"">4</a>", , , ControlDialog.EnumWebLinkAbstract.SORT_NAME Or ControlDialog.EnumWebLinkAbstract.SORT_FILETYPE))
+        Assert.Equal({"INDEX.HTM"}, ControlDialog.WebBrowser_GetLinks("<A HREF=""INDEX.HTM"">Home</A>"))
         Assert.Null(ControlDialog.WebBrowser_GetLinks("<p>no link</p>"))
     End Sub
 
@@ -59,6 +61,7 @@ Public Class ControlDialogTests
         Dim Html As String = "a&lt;b&gt;&nbsp;&amp;&nbsp;&quot;c&quot;&nbsp;&#39;d&#39;&nbsp;&copy;"
         Assert.Equal(Html, ControlDialog.Convert_HTMLSpecialCharFromNormal(Plain))
         Assert.Equal(Plain, ControlDialog.Convert_HTMLSpecialChar(Html))
+        Assert.Equal("&lt;b&gt;", ControlDialog.Convert_HTMLSpecialChar("&amp;lt;b&amp;gt;"))
     End Sub
 
     ' Job 32: nested tags and <br> inside, attributes out through Pull, no closing tag.
@@ -71,7 +74,7 @@ Public Class ControlDialogTests
         Assert.Equal("", ControlDialog.HtmlTagGet(Html, 1, "p"))
     End Sub
 
-    ' Job 33: with and without attributes, by Idx, resuming at Ofs.
+    ' Job 33: with and without attributes, by Idx, resuming at Ofs, attributes out through Pull.
     <Fact>
     Public Sub GetsXmlTagContent()
         Dim Xml As String = "<r><i>A</i><i k=""1"">B</i><i>C</i></r>"
@@ -82,6 +85,9 @@ Public Class ControlDialogTests
         Assert.Equal(12, Ofs)
         Assert.Equal("C", ControlDialog.Web_XmlTagGet(Xml, "i", Ofs, 1))
         Assert.Equal("", ControlDialog.Web_XmlTagGet(Xml, "x"))
+        Dim Pull As String = ""
+        ControlDialog.Web_XmlTagGet(Xml, "i", 1, 1, Pull)
+        Assert.Equal("k=""1""", Pull)
     End Sub
 
     ' Job 34: from a server on 127.0.0.1 that the test starts; a port with no server fails.
