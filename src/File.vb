@@ -437,7 +437,7 @@ Public ReadOnly Property Parent() As String
 		Else
 			' The name of the folder that holds the file. For "C:\a\b.txt", Path is "C:\a", so
 			' this gives "a".
-			Parent = Right(Path, InStr(1, StrReverse(Path), "\") - 1)
+			Parent = Mid(Path, InStrRev(Path, "\") + 1)
 		End If
 	End Get
 End Property
@@ -738,6 +738,7 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 
 	'既存のルートフォルダを全て削除
 	File_Delete(RootFolder)
+	MakeFolder(RootFolder)
 
 	Dim Line() As String
 

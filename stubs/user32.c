@@ -2,6 +2,7 @@
    src/WindowsAPI.vb declares, answered from the real X windows. A handle is an X window id. */
 #include <stdlib.h>
 #include <string.h>
+#include <strings.h>
 #include <X11/Xatom.h>
 #include <X11/Xlib.h>
 #include <X11/Xutil.h>
@@ -56,13 +57,22 @@ static int copy_out(char *Text, char *Buffer, int Size)
     return Len;
 }
 
+/* A STRING title passes unchanged (Mono writes its forms' UTF-8 titles so); a title of another
+   type, such as COMPOUND_TEXT or UTF8_STRING from other programs, is converted to UTF-8. */
 int GetWindowTextA(int hWnd, char *lpString, int nMaxCount)
 {
-    char *Name = NULL;
-    int Len;
-    if (!display() || !XFetchName(Dpy, hWnd, &Name)) return copy_out(NULL, lpString, nMaxCount);
-    Len = copy_out(Name, lpString, nMaxCount);
-    XFree(Name);
+    XTextProperty Name = { NULL };
+    char **List = NULL;
+    int Count = 0, Len;
+    if (!display() || !XGetWMName(Dpy, hWnd, &Name)) return copy_out(NULL, lpString, nMaxCount);
+    if (Name.encoding == XA_STRING)
+        Len = copy_out((char *)Name.value, lpString, nMaxCount);
+    else if (Xutf8TextPropertyToTextList(Dpy, &Name, &List, &Count) >= Success && Count > 0)
+        Len = copy_out(List[0], lpString, nMaxCount);
+    else
+        Len = copy_out(NULL, lpString, nMaxCount);
+    if (List) XFreeStringList(List);
+    XFree(Name.value);
     return Len;
 }
 
@@ -77,7 +87,8 @@ int GetClassNameA(int hWnd, char *lpClassName, int nMaxCount)
     return Len;
 }
 
-/* A top-level window whose title and class match those given; NULL matches any. */
+/* A top-level window whose title and class match those given, as Windows compares them: without
+   regard to case; NULL matches any. */
 int FindWindowA(const char *lpClassName, const char *lpWindowName)
 {
     char Text[1024];
@@ -86,8 +97,8 @@ int FindWindowA(const char *lpClassName, const char *lpWindowName)
     if (!display()) return 0;
     List = children(DefaultRootWindow(Dpy), &Parent, &N);
     while (N-- > 0 && Found == 0) {
-        if (lpWindowName && (GetWindowTextA(List[N], Text, sizeof Text), strcmp(Text, lpWindowName) != 0)) continue;
-        if (lpClassName && (GetClassNameA(List[N], Text, sizeof Text), strcmp(Text, lpClassName) != 0)) continue;
+        if (lpWindowName && (GetWindowTextA(List[N], Text, sizeof Text), strcasecmp(Text, lpWindowName) != 0)) continue;
+        if (lpClassName && (GetClassNameA(List[N], Text, sizeof Text), strcasecmp(Text, lpClassName) != 0)) continue;
         Found = List[N];
     }
     if (List) XFree(List);

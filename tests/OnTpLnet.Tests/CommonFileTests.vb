@@ -67,6 +67,8 @@ Public Class CommonFileTests
         Assert.Equal("C:\dir.x\sub\name.tar", CommonFile.PathBase)
         Assert.Equal("C:\dir.x\sub", CommonFile.ParentPath)
         Assert.Equal("sub", CommonFile.Parent)
+        CommonFile.Full = "docs\readme.md"
+        Assert.Equal("docs", CommonFile.Parent)
         Assert.Equal("", CommonFile.Ext("a\b"))
         Assert.Equal("b", CommonFile.Name)
         Assert.Equal("", CommonFile.Path("plain"))
@@ -129,6 +131,11 @@ Public Class CommonFileTests
         Assert.Equal("ElementDummy.." & vbCrLf, File.ReadAllText(Dir & "/root/Top/1 A：B/2 Leaf"))
         Assert.True(File.Exists(Dir & "/root/Top/3 C"))
         Assert.True(File.Exists(Dir & "/root/4 Top①"))
+        ' The first entry is a file in the new root.
+        File.WriteAllText(Dir & "/o.txt", "readme" & vbLf & "docs" & vbLf & vbTab & "guide" & vbLf & "END" & vbLf)
+        CommonFile.MakeFolderAuto(Dir & "\o.txt", Dir & "\root")
+        Assert.True(File.Exists(Dir & "/root/readme"))
+        Assert.True(File.Exists(Dir & "/root/1 docs/2 guide"))
     End Sub
 
     ' Job 54

@@ -94,6 +94,8 @@ Public Class ControlFormTests
     Public Sub GetsClassByTitle()
         MakeWindow(0, "OnTpClassed", "classed")
         Assert.Equal("OnTpClassed", ControlForm.Get_WindowClass("classed"))
+        ' Titles compare without regard to case, as on Windows.
+        Assert.Equal("OnTpClassed", ControlForm.Get_WindowClass("CLASSED"))
         Assert.Equal("", ControlForm.Get_WindowClass("no window has this title"))
     End Sub
 
@@ -122,9 +124,9 @@ Public Class ControlFormTests
     ' Job 43
     <Fact>
     Public Sub GetsClassAndTitleOfHandle()
-        Dim W As Integer = MakeWindow(0, "OnTpNamed", "named")
+        Dim W As Integer = MakeWindow(0, "OnTpNamed", "名前付き")
         Assert.Equal("OnTpNamed", ControlForm.MyGetClassName(W))
-        Assert.Equal("named", ControlForm.MyGetWindowText(W))
+        Assert.Equal("名前付き", ControlForm.MyGetWindowText(W))
     End Sub
 
     ' Job 44: "(n)" picks the n-th child of that class, from 0.
