@@ -62,15 +62,14 @@ static int copy_out(char *Text, char *Buffer, int Size)
 int GetWindowTextA(int hWnd, char *lpString, int nMaxCount)
 {
     XTextProperty Name = { NULL };
-    char **List = NULL;
+    char **List = NULL, *Text = NULL;
     int Count = 0, Len;
     if (!display() || !XGetWMName(Dpy, hWnd, &Name)) return copy_out(NULL, lpString, nMaxCount);
     if (Name.encoding == XA_STRING)
-        Len = copy_out((char *)Name.value, lpString, nMaxCount);
+        Text = (char *)Name.value;
     else if (Xutf8TextPropertyToTextList(Dpy, &Name, &List, &Count) >= Success && Count > 0)
-        Len = copy_out(List[0], lpString, nMaxCount);
-    else
-        Len = copy_out(NULL, lpString, nMaxCount);
+        Text = List[0];
+    Len = copy_out(Text, lpString, nMaxCount);
     if (List) XFreeStringList(List);
     XFree(Name.value);
     return Len;
