@@ -37,8 +37,10 @@ Friend Module CommonMath
     Public Function Compare_NoErrorCheck(ByVal Alg As String) As Boolean
         ' Each pass rewrites negations first, then the "&" rules, then the "|" rules, then
         ' brackets holding one letter. So "&" is reduced before "|" within a pass: "T|T&F"
-        ' becomes "T|F" and then "T" in the same pass.
+        ' becomes "T|F" and then "T" in the same pass. A pass that changes nothing ends the
+        ' loop, so an expression that cannot be reduced, such as "T(F)", gives False.
         While 1 < Len(Alg)
+            Dim Before As String = Alg
             Alg = Replace(Alg, "!T", "F")
             Alg = Replace(Alg, "!F", "T")
 
@@ -54,6 +56,7 @@ Friend Module CommonMath
 
             Alg = Replace(Alg, "(T)", "T")
             Alg = Replace(Alg, "(F)", "F")
+            If Alg = Before Then Exit While
         End While
         ' Any end result other than exactly "T" returns False. This includes empty input,
         ' because Len 0 skips the loop.

@@ -7,6 +7,8 @@ Public Class CommonMathTests
         Assert.False(CommonMath.Compare("T&(F|F)"))
         Assert.True(CommonMath.Compare_NoErrorCheck("T|T&F"))
         Assert.False(CommonMath.Compare_NoErrorCheck(""))
+        ' An expression that passes the check but never reduces gives False.
+        Assert.False(CommonMath.Compare("T(F)"))
         ' "&" binds tighter than "|".
         Assert.True(CommonMath.Compare("F&F&F|T"))
         Assert.True(CommonMath.Compare("T|F&(F)"))
