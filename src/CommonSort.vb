@@ -51,7 +51,9 @@ Friend Module CommonSort
             MixOrMax = CLng(Int32.MaxValue) + 1
             N = 0
             For i = 0 To UBound(List)
-                Last = Int32.MinValue
+                ' One below Int32.MinValue, so every Integer is above it and each descending pass
+                ' picks an index.
+                Last = CLng(Int32.MinValue) - 1
                 For j = 0 To UBound(List)
                     If Not UsedIndex(j) And Last < List(j) Then
                         Index = j
@@ -80,7 +82,9 @@ Friend Module CommonSort
             Last = Int64.MinValue + 1
             N = 0
             For i = 0 To UBound(List)
-                MixOrMax = Int64.MaxValue
+                ' No Long lies beyond every other, so each pass starts from its first unused element.
+                Index = Array.IndexOf(UsedIndex, False)
+                MixOrMax = List(Index)
                 For j = 0 To UBound(List)
                     ' As in Get_SortInteger, strict comparison keeps ties in original index order.
                     If Not UsedIndex(j) And List(j) < MixOrMax Then
@@ -97,7 +101,8 @@ Friend Module CommonSort
             MixOrMax = Int64.MaxValue
             N = 0
             For i = 0 To UBound(List)
-                Last = Int64.MinValue + 1
+                Index = Array.IndexOf(UsedIndex, False)
+                Last = List(Index)
                 For j = 0 To UBound(List)
                     If Not UsedIndex(j) And Last < List(j) Then
                         Index = j
@@ -124,7 +129,9 @@ Friend Module CommonSort
             Last = -72057594037927936.0
             N = 0
             For i = 0 To UBound(List)
-                MixOrMax = 72057594037927936.0
+                ' Each pass starts from its first unused element, so no value is out of reach.
+                Index = Array.IndexOf(UsedIndex, False)
+                MixOrMax = List(Index)
                 For j = 0 To UBound(List)
                     ' As in Get_SortInteger, strict comparison keeps ties in original index order.
                     If Not UsedIndex(j) And List(j) < MixOrMax Then
@@ -141,7 +148,8 @@ Friend Module CommonSort
             MixOrMax = 72057594037927936.0
             N = 0
             For i = 0 To UBound(List)
-                Last = -72057594037927936.0
+                Index = Array.IndexOf(UsedIndex, False)
+                Last = List(Index)
                 For j = 0 To UBound(List)
                     If Not UsedIndex(j) And Last < List(j) Then
                         Index = j

@@ -10,6 +10,8 @@ Public Class CommonSortTests
         Assert.Equal(New Integer() {0, 2, 1}, CommonSort.Get_SortLong({5L, 1L, 5L}, DN))
         Assert.Equal(New Integer() {2, 0, 1}, CommonSort.Get_SortDouble({0.5, 2.0, -1.0}, UP))
         Assert.Equal(New Integer() {1, 0, 2}, CommonSort.Get_SortDouble({0.5, 2.0, -1.0}, DN))
+        Assert.Equal(New Integer() {1, 0}, CommonSort.Get_SortDouble({1.0E+20, 0.5}, UP))
+        Assert.Equal(New Integer() {1, 0}, CommonSort.Get_SortDouble({-1.0E+20, 0.5}, DN))
         Assert.Equal(New Integer() {2, 0, 1}, CommonSort.Get_SortString({"b", "c", "b"}, UP))
         Assert.Equal(New Integer() {1, 2, 0}, CommonSort.Get_SortString({"b", "c", "b"}, DN))
         Assert.Equal(New Integer() {1, 0}, CommonSort.Get_SortString({"黒", "白"}, UP))
