@@ -66,7 +66,8 @@ Module ControlDialog
         ReDim FA(1)
         i = 1
         ' Only "<a " and "<A " start a link. Each HtmlTagGet call moves i past the opening tag
-        ' through its ByRef offset, and Tly receives the tag's attribute text.
+        ' through its ByRef offset, and Tly receives the tag's attribute text; an anchor with no
+        ' content gives its link too.
         Do While i < Len(Html)
             Dim Rly As Boolean = True
             FA(0) = InStr(i, Html, "<a ")
@@ -81,20 +82,16 @@ Module ControlDialog
                     i = FA(1)
                     s = HtmlTagGet(Html, i, "A", Tly)
                 End If
-                If s = "" Then
-                    Rly = False
+                Br = Common.InString(1, Tly, "href="",HREF=""", 0, -1)
+                If Not Br = 0 Then
+                    s1 = CommonStr.MidToken(1, Tly, Mid(Tly, Br, 6), """")
+                    If Not s1 = "" Then
+                        CommonArr.AddStr(Up, s1)
+                    End If
                 Else
-                    Br = Common.InString(1, Tly, "href="",HREF=""", 0, -1)
-                    If Not Br = 0 Then
-                        s1 = CommonStr.MidToken(1, Tly, Mid(Tly, Br, 6), """")
-                        If Not s1 = "" Then
-                            CommonArr.AddStr(Up, s1)
-                        End If
-                    Else
-                        ' A tag without an href attribute contributes its whole attribute text.
-                        If Not Tly = "" Then
-                            CommonArr.AddStr(Up, Tly)
-                        End If
+                    ' A tag without an href attribute contributes its whole attribute text.
+                    If Not Tly = "" Then
+                        CommonArr.AddStr(Up, Tly)
                     End If
                 End If
             End If
@@ -124,12 +121,12 @@ Module ControlDialog
                     Else
                         Ss = Base
                         Do While Left(s1, 3) = "../"
-                            ' Each leading "../" removes one level from Base with
-                            ' Path.GetDirectoryName.
-                            Ss = System.IO.Path.GetDirectoryName(Ss)
+                            ' Each leading "../" removes one level from Base, up to its
+                            ' last "/", so the slashes of a URL stay as they are.
+                            Ss = Left(Ss, InStrRev(Ss, "/") - 1)
                             s1 = Right(s1, Len(s1) - 3)
                         Loop
-                        s1 = System.IO.Path.GetDirectoryName(Ss) _
+                        s1 = Left(Ss, InStrRev(Ss, "/") - 1) _
                             & "/" & IIf(Not Left(s1, 1) = "/", s1, Right(s1, Len(s1) - 1))
                     End If
                 End If
@@ -188,7 +185,7 @@ NextFor:
     Public Function WebBrowser_GetItem(ByVal Obj As WebBrowser, _
             Optional ByVal SerTag As String = "", Optional ByVal SerDef As String = "", _
             Optional ByVal SerTyp As String = "") As Long
-        ' The error handler is installed only when Common.IsPrm() is true, and it then returns 0.
+        ' The error handler is installed only when Common.IsPrm() is true, and it then returns -1.
         If Common.IsPrm() Then On Error GoTo ExceptionProc
 
         Dim i As Integer
@@ -212,7 +209,7 @@ NextFor:
         End With
 
 ExceptionProc:
-        Return Nothing
+        Return -1
     End Function
 
     '----Htmlの特殊文字を変換
@@ -344,18 +341,21 @@ ExceptionProc:
 
     '----WEBからのダウンロード
     Public Function Web_DownLoad(ByVal Url As String, Optional ByVal FileName As String = "") As Byte()
-        Dim WC As New System.Net.WebClient()
-        ' DownloadData throws on network or HTTP errors, so no file is written then. An existing
-        ' file is overwritten.
-        Web_DownLoad = WC.DownloadData(Url)
+        Using WC As New System.Net.WebClient()
+            ' DownloadData throws on network or HTTP errors, so no file is written then. An
+            ' existing file is overwritten.
+            Web_DownLoad = WC.DownloadData(Url)
+        End Using
         If Not FileName = "" Then System.IO.File.WriteAllBytes(FileName, Web_DownLoad)
     End Function
 
     '----WEBからのテキストダウンロード
     Public Function Web_DownLoadText(ByVal Url As String, Optional ByVal FileName As String = "") As String
-        Dim WC As New System.Net.WebClient()
-        ' The text is decoded with WC.Encoding at its default, and WriteAllText saves it as UTF-8.
-        Web_DownLoadText = WC.DownloadString(Url)
+        Using WC As New System.Net.WebClient()
+            ' The text is decoded with WC.Encoding at its default, and WriteAllText saves it as
+            ' UTF-8.
+            Web_DownLoadText = WC.DownloadString(Url)
+        End Using
         If Not FileName = "" Then System.IO.File.WriteAllText(FileName, Web_DownLoadText)
     End Function
 

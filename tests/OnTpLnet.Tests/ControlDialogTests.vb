@@ -39,6 +39,9 @@ Public Class ControlDialogTests
         Assert.Equal({"b.txt", "../up/a.html", "c.css"}, ControlDialog.WebBrowser_GetLinks(Html, "[.bc]*", , ControlDialog.EnumWebLinkAbstract.SORT_FILETYPE Or ControlDialog.EnumWebLinkAbstract.SORT_DOWN Or ControlDialog.EnumWebLinkAbstract.WITHOUT_BOOKMARK Or ControlDialog.EnumWebLinkAbstract.ONLY_UNIQUE))
         Assert.Equal({"c.html", "d.html", "a.png", "b.png"}, ControlDialog.WebBrowser_GetLinks("<a href=""b.png"">1</a><a href=""c.html"">2</a><a href=""a.png"">3</a><a href=""d.html"">4</a>", , , ControlDialog.EnumWebLinkAbstract.SORT_NAME Or ControlDialog.EnumWebLinkAbstract.SORT_FILETYPE))
         Assert.Equal({"INDEX.HTM"}, ControlDialog.WebBrowser_GetLinks("<A HREF=""INDEX.HTM"">Home</A>"))
+        ' An empty anchor does not end the scan; a URL base keeps its slashes.
+        Assert.Equal({"a.txt", "b.txt"}, ControlDialog.WebBrowser_GetLinks("<a name=""top""></a><a href=""a.txt""></a><a href=""b.txt"">B</a>"))
+        Assert.Equal({"http://h/s/up/a.html"}, ControlDialog.WebBrowser_GetLinks("<a href=""../up/a.html"">A</a>", , "http://h/s/d/", ControlDialog.EnumWebLinkAbstract.FULLPATH))
         Assert.Null(ControlDialog.WebBrowser_GetLinks("<p>no link</p>"))
     End Sub
 
