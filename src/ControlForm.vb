@@ -249,7 +249,9 @@ Module ControlForm
         Dim Lst() As Integer = Nothing
         Dim i As Integer
 
-        i = WindowsAPI.GetForegroundWindow()
+        ' The walk starts at the top of the stacking order (GW_HWNDFIRST, 0), so windows above the
+        ' foreground window, such as those kept on top, are listed too.
+        i = WindowsAPI.GetWindow(WindowsAPI.GetForegroundWindow(), 0)
         Do While i > 0
 
             '取得条件

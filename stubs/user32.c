@@ -104,7 +104,8 @@ int FindWindowA(const char *lpClassName, const char *lpWindowName)
     return (int)Found;
 }
 
-/* GW_CHILD (5): the child highest in stacking order; GW_HWNDNEXT (2): the sibling below. */
+/* GW_CHILD (5): the child highest in stacking order; GW_HWNDFIRST (0): the highest sibling;
+   GW_HWNDNEXT (2): the sibling below. */
 int GetWindow(int hWnd, int uCmd)
 {
     Window Parent, *List, Result = 0;
@@ -113,11 +114,12 @@ int GetWindow(int hWnd, int uCmd)
     if (uCmd == 5) {
         List = children(hWnd, &Parent, &N);
         if (N > 0) Result = List[N - 1];
-    } else if (uCmd == 2) {
+    } else if (uCmd == 0 || uCmd == 2) {
         List = children(hWnd, &Parent, &N);
         if (List) XFree(List);
         List = children(Parent, &Parent, &N);
-        for (I = 1; I < N; I++)
+        if (uCmd == 0 && N > 0) Result = List[N - 1];
+        for (I = 1; uCmd == 2 && I < N; I++)
             if (List[I] == (Window)hWnd) Result = List[I - 1];
     } else {
         return 0;

@@ -114,9 +114,13 @@ Public Class ControlFormTests
     <Fact>
     Public Sub ListsWindowsByWildcards()
         Dim X1 As Integer = MakeWindow(0, "OnTpListA", "one x")
+        Focus(X1)
+        ' X2 lies above the foreground window X1.
         Dim X2 As Integer = MakeWindow(0, "OnTpListB", "two x")
         MakeWindow(0, "OnTpListC", "three")
-        Assert.Equal({X2, X1}, ControlForm.FindWindowList("OnTpList*", "*x"))
+        Dim Found() As Integer = ControlForm.FindWindowList("OnTpList*", "*x")
+        Focus(1)
+        Assert.Equal({X2, X1}, Found)
         Assert.Equal({X1}, ControlForm.FindWindowList("OnTpListA"))
         Assert.Null(ControlForm.FindWindowList("NoSuchClass"))
     End Sub

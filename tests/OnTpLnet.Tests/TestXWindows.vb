@@ -15,6 +15,7 @@ Module TestXWindows
     Private Declare Function XSetClassHint Lib "libX11.so.6" (ByVal D As IntPtr, ByVal W As IntPtr, ByRef Hint As XClassHint) As Integer
     Private Declare Sub Xutf8SetWMProperties Lib "libX11.so.6" (ByVal D As IntPtr, ByVal W As IntPtr, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal Name As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByVal IconName As String, ByVal Argv As IntPtr, ByVal Argc As Integer, ByVal SizeHints As IntPtr, ByVal WMHints As IntPtr, ByVal ClassHints As IntPtr)
     Private Declare Function XMapWindow Lib "libX11.so.6" (ByVal D As IntPtr, ByVal W As IntPtr) As Integer
+    Private Declare Function XSetInputFocus Lib "libX11.so.6" (ByVal D As IntPtr, ByVal W As IntPtr, ByVal RevertTo As Integer, ByVal Time As IntPtr) As Integer
     Private Declare Function XSync Lib "libX11.so.6" (ByVal D As IntPtr, ByVal Discard As Integer) As Integer
 
     Private Dpy As IntPtr
@@ -30,5 +31,11 @@ Module TestXWindows
         XSync(Dpy, 0)
         Return W.ToInt32()
     End Function
+
+    ''' <summary>Gives W the input focus; 1 (PointerRoot) gives it back to no window in particular.</summary>
+    Public Sub Focus(ByVal W As Integer)
+        XSetInputFocus(Dpy, New IntPtr(W), 1, IntPtr.Zero)
+        XSync(Dpy, 0)
+    End Sub
 
 End Module
