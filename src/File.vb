@@ -180,6 +180,8 @@ Public Sub File_Copy(ByRef file_a As String, ByRef file_b As String, Optional By
 	op.fFlags = Flags
 
 	ret = SHFileOperation(op)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pfrom)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pto)
 
 End Sub
 
@@ -196,6 +198,8 @@ Public Sub File_Move(ByRef file_a As String, ByRef file_b As String, Optional By
 	op.fFlags = Flags
 
 	ret = SHFileOperation(op)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pfrom)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pto)
 
 End Sub
 
@@ -214,6 +218,8 @@ Public Sub File_Delete(ByRef file_a As String, Optional ByRef Flags As ENUM_FILE
 	op.fFlags = Flags
 
 	ret = SHFileOperation(op)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pfrom)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pto)
 
 End Sub
 
@@ -229,6 +235,8 @@ Public Sub File_Rename(ByRef file_a As String, ByRef file_b As String, Optional 
 	op.fFlags = Flags
 
 	ret = SHFileOperation(op)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pfrom)
+	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pto)
 
 End Sub
 
@@ -278,6 +286,7 @@ Private Function GetSpecialFolderPath(ByVal hWnd As Integer, ByVal Index As Inte
 	If r = 0 Then
 		'続けて文字列に変換
 		r = SHGetPathFromIDList(pidl, wBuffer)
+		System.Runtime.InteropServices.Marshal.FreeCoTaskMem(pidl)
 		If r Then
 			'終端を探し、　文字数を数えて、Left$()で必要な文字数だけ返す
 			Buffer = Left$(wBuffer, InStr(wBuffer, Chr(0)) - 1)
@@ -398,10 +407,10 @@ Public ReadOnly Property Ext(Optional ByVal FileName As String = "") As String
 		If FileName <> "" Then
 			m_FileName = FileName
 		End If
-		If InStr(1, m_FileName, ".", CompareMethod.Text) = 0 Then
+		If InStr(1, CommonFile.Name(), ".", CompareMethod.Text) = 0 Then
 			Ext = ""
 		Else
-			' Takes the text after the last dot, and returns "" when there is no dot at all.
+			' Takes the text after the last dot, and returns "" when the name has no dot.
 			Ext = Right(m_FileName, InStr(1, StrReverse(m_FileName), ".", CompareMethod.Text) - 1)
 		End If
 	End Get
@@ -452,7 +461,8 @@ Public Function File_OpenRead( _
 
 	If FileName = "" Then FileName = m_FileName
 
-	' The file number is taken before opening. If the open fails, -1 is returned instead.
+	' The file number is taken before opening. If the open or a skipped line fails, the file is
+	' closed and -1 is returned instead.
 	File_OpenRead = FreeFile()
 
 	On Error GoTo ErrorHandler
@@ -483,6 +493,7 @@ Public Function File_OpenRead( _
 
 	Exit Function
 ErrorHandler:
+	FileClose(File_OpenRead)
 	Return ErrorHandler_FileOpen(FileName)
 
 End Function
@@ -540,6 +551,8 @@ Public Function File_OpenReadBinary( _
 
 	Dim ret() As Byte, wHandle As Integer
 	wHandle = File_OpenRead(FileName, ENUM_FILE_TYPE.FILE_TYPE_BINARY)
+	' A file that cannot be opened gives Nothing, after File_OpenRead's message.
+	If wHandle = -1 Then Return Nothing
 	' The array is sized to the file length so FileGet reads the whole file. An empty file gives
 	' ReDim ret(-1), a zero-length array.
 	ReDim Preserve ret((LOF(wHandle) - 1))
@@ -561,6 +574,7 @@ Public Function File_OpenReadString( _
 
 	Dim wHandle As Integer
 	wHandle = File_OpenRead(FileName, ENUM_FILE_TYPE.FILE_TYPE_TEXT, Ofst)
+	If wHandle = -1 Then Return wLine
 
 	' Every kept line gets CRLF appended, so non-empty output ends with CRLF and an empty file
 	' gives "".
@@ -602,6 +616,7 @@ Public Function File_OpenReadToken( _
 	Dim ret() As String = {}
 	Dim wHandle As Integer
 	wHandle = File_OpenRead(FileName, ENUM_FILE_TYPE.FILE_TYPE_TEXT, Ofst)
+	If wHandle = -1 Then Return ret
 	Dim i As Integer
 	Dim wStr As String
 
@@ -633,6 +648,7 @@ Public Function File_OpenReadArrayCSV( _
 
 	Dim wHandle As Integer
 	wHandle = File_OpenRead(FileName, ENUM_FILE_TYPE.FILE_TYPE_TEXT)
+	If wHandle = -1 Then Return Nothing
 	Dim wStr As String
 	Dim i, j As Integer
 	Dim Cnts() As Integer = {}
@@ -706,6 +722,7 @@ Public Sub File_OpenWriteString(Optional ByRef FileName As String = "", Optional
 
 	Dim wHandle As Integer
 	wHandle = File_OpenWrite(FileName, ENUM_FILE_TYPE.FILE_TYPE_TEXT)
+	If wHandle = -1 Then Exit Sub
 
     ' PrintLine adds a line break after Txt.
     PrintLine(wHandle, Txt)
@@ -735,6 +752,8 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 
 	Dim wHandle As Integer
 	wHandle = File_OpenRead(FileName, ENUM_FILE_TYPE.FILE_TYPE_TEXT)
+	' Without an outline the existing root folder is kept.
+	If wHandle = -1 Then Exit Sub
 
 	'既存のルートフォルダを全て削除
 	File_Delete(RootFolder)
@@ -742,7 +761,8 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 
 	Dim Line() As String
 
-	wStr = LineInput(wHandle)
+	' An empty outline leaves the root empty.
+	If Not EOF(wHandle) Then wStr = LineInput(wHandle)
 
 	' The read runs one line ahead: wBuf is the current entry and wStr is the next line. When EOF
 	' is reached after reading a line, that last line is never made into an entry, so an outline
@@ -751,7 +771,7 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 
 		' Characters that are illegal in file names become their full-width forms. As a result a
 		' comment marker "//" appears here as "／／".
-		wBuf = CommonStr.Replaces(wStr, "\,:,/,*,?,"",<,>,|", "￥,：,／,＊,？,"",＜,＞,｜", ",")
+		wBuf = CommonStr.Replaces(wStr, "\,:,/,*,?,"",<,>,|", "￥,：,／,＊,？," & ChrW(&HFF02) & ",＜,＞,｜", ",")
 
 		wStr = LineInput(wHandle)
 
@@ -897,6 +917,7 @@ Public Sub LogAdd( _
 
 	Dim wHandle As Integer
 	wHandle = File_OpenAppend(FileName)
+	If wHandle = -1 Then Exit Sub
 
 	' Print adds no line break, so Mes must carry its own.
 	Print(wHandle, Mes)
@@ -929,6 +950,7 @@ Public Sub MakeNullFile(ByRef FileName As String)
 	Dim wHandle As Integer
 	' Opening in binary after the Kill in File_OpenWrite leaves a zero-length file.
 	wHandle = File_OpenWrite(FileName)
+	If wHandle = -1 Then Exit Sub
 	FileClose(wHandle)
 
 End Sub

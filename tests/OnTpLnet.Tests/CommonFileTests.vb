@@ -97,6 +97,9 @@ Public Class CommonFileTests
         Assert.Equal("head" & vbCrLf & "a" & vbCrLf & "//c" & vbCrLf & "b" & vbCrLf, CommonFile.File_OpenReadString(Dir & "\t.txt", 0, True))
         Assert.Equal({"a", "", "b"}, CommonFile.File_OpenReadToken(Dir & "\t.txt", 1, True))
         Assert.Equal({"head", "a", "//c", "b"}, CommonFile.File_OpenReadToken(Dir & "\t.txt", 0, False, True))
+        ' A file that cannot be opened gives "" after its message.
+        AcceptNextDialog()
+        Assert.Equal("", CommonFile.File_OpenReadString(Dir & "\missing.txt"))
     End Sub
 
     ' Job 51: [column, row]; quotes keep a delimiter only without FlgRpd.
@@ -117,25 +120,35 @@ Public Class CommonFileTests
         CommonFile.MakeNullFile(Dir & "\n.txt")
         Assert.Equal("text" & vbCrLf, File.ReadAllText(Dir & "/s.txt"))
         Assert.Equal(0L, New FileInfo(Dir & "/n.txt").Length)
+        ' A file that cannot be opened is passed over after its message.
+        AcceptNextDialog()
+        CommonFile.File_OpenWriteString(Dir & "\missing\s.txt", "text")
     End Sub
 
     ' Job 53: folders for parents, files for leaves, numbered names, a circled suffix for a repeat.
     <Fact>
     Public Sub BuildsFolderTreeFromOutline()
         File.WriteAllText(Dir & "/o.txt", "Top" & vbLf & vbTab & "A:B" & vbLf & vbTab & vbTab & "Leaf" & vbLf &
-                          vbTab & "C" & vbLf & "//note" & vbLf & "Top" & vbLf & "END" & vbLf)
+                          vbTab & "C""q" & vbLf & "//note" & vbLf & "Top" & vbLf & "END" & vbLf)
         Directory.CreateDirectory(Dir & "/root/stale")
         CommonFile.MakeFolderAuto(Dir & "\o.txt", Dir & "\root")
         Assert.Equal({"4 Top①", "Top"}, Directory.GetFileSystemEntries(Dir & "/root").Select(Function(P) IO.Path.GetFileName(P)).OrderBy(Function(P) P, StringComparer.Ordinal))
         Assert.True(Directory.Exists(Dir & "/root/Top/1 A：B"))
         Assert.Equal("ElementDummy.." & vbCrLf, File.ReadAllText(Dir & "/root/Top/1 A：B/2 Leaf"))
-        Assert.True(File.Exists(Dir & "/root/Top/3 C"))
+        Assert.True(File.Exists(Dir & "/root/Top/3 C" & ChrW(&HFF02) & "q"))
         Assert.True(File.Exists(Dir & "/root/4 Top①"))
         ' The first entry is a file in the new root.
         File.WriteAllText(Dir & "/o.txt", "readme" & vbLf & "docs" & vbLf & vbTab & "guide" & vbLf & "END" & vbLf)
         CommonFile.MakeFolderAuto(Dir & "\o.txt", Dir & "\root")
         Assert.True(File.Exists(Dir & "/root/readme"))
         Assert.True(File.Exists(Dir & "/root/1 docs/2 guide"))
+        ' No outline keeps the root; an empty one empties it.
+        AcceptNextDialog()
+        CommonFile.MakeFolderAuto(Dir & "\none.txt", Dir & "\root")
+        Assert.True(File.Exists(Dir & "/root/readme"))
+        File.WriteAllText(Dir & "/o.txt", "")
+        CommonFile.MakeFolderAuto(Dir & "\o.txt", Dir & "\root")
+        Assert.Empty(Directory.GetFileSystemEntries(Dir & "/root"))
     End Sub
 
     ' Job 54
