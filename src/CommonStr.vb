@@ -81,11 +81,12 @@ Module CommonStr
     '        つまりすべての途中にある""を除く
         If St = "" Then StrExcludeDblQuart = "" : Exit Function
         If Left(St, 1) <> """" Or Right(St, 1) <> """" Then StrExcludeDblQuart = St : Exit Function
-        ' Doubled quotes are collapsed before the outer ones are stripped. So "a""b" in quotes
-        ' gives a"b, and a quoted empty string gives "".
-        St = Replace(St, """""", """")
+        ' The outer quotes are stripped before doubled quotes are collapsed. So "a""b" in quotes
+        ' gives a"b, a quoted "" gives ", and a quoted empty string gives "" (String.Replace keeps
+        ' it "", where VB's Replace would give Nothing).
         If Left(St, 1) = """" Then St = Right(St, Len(St) - 1)
         If Right(St, 1) = """" Then St = Left(St, Len(St) - 1)
+        St = St.Replace("""""", """")
         StrExcludeDblQuart = St
     End Function
 
