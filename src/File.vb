@@ -150,15 +150,15 @@ Public Function OpenDialogFolder(ByVal Obj As System.Windows.Forms.Form) As Stri
 End Function
 
 '--- ファイル操作
-Private m_Object As Form
+Private m_Owner As Form
 Private m_FileName As String
 
-Public Property Object_Renamed() As Form
+Public Property Owner() As Form
 	Get
-		Object_Renamed = m_Object
+		Owner = m_Owner
 	End Get
 	Set(ByVal Value As Form)
-		m_Object = Value
+		m_Owner = Value
 	End Set
 End Property
 
@@ -168,9 +168,9 @@ Public Sub File_Copy(ByRef file_a As String, ByRef file_b As String, Optional By
 
 	Dim ret As Integer
 
-	' Object_Renamed must be set before any shell operation runs. Reading Handle through a Nothing
+	' Owner must be set before any shell operation runs. Reading Handle through a Nothing
 	' form throws NullReferenceException.
-	op.hWnd = m_Object.Handle
+	op.hWnd = m_Owner.Handle
 	op.wfunc = FO_COPY
 	' SHFileOperation reads pFrom and pTo as lists that end with a double null.
 	' StringToCoTaskMemAnsi adds one null and the appended vbNullChar supplies the second, so only
@@ -191,7 +191,7 @@ Public Sub File_Move(ByRef file_a As String, ByRef file_b As String, Optional By
 
 	Dim ret As Integer
 
-	op.hWnd = m_Object.Handle
+	op.hWnd = m_Owner.Handle
 	op.wfunc = FO_MOVE
 	op.pfrom = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(file_a & vbNullChar)
 	op.pto = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(file_b & vbNullChar)
@@ -212,7 +212,7 @@ Public Sub File_Delete(ByRef file_a As String, Optional ByRef Flags As ENUM_FILE
 	Dim op As SHFILEOPSTRUCT
 	Dim ret As Integer
 
-	op.hWnd = m_Object.Handle
+	op.hWnd = m_Owner.Handle
 	op.wfunc = FO_DELETE
 	op.pfrom = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(file_a & vbNullChar)
 	op.fFlags = Flags
@@ -228,7 +228,7 @@ Public Sub File_Rename(ByRef file_a As String, ByRef file_b As String, Optional 
 	Dim op As SHFILEOPSTRUCT
 	Dim ret As Integer
 
-	op.hWnd = m_Object.Handle
+	op.hWnd = m_Owner.Handle
 	op.wfunc = FO_RENAME
 	op.pfrom = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(file_a & vbNullChar)
 	op.pto = System.Runtime.InteropServices.Marshal.StringToCoTaskMemAnsi(file_b & vbNullChar)

@@ -7,7 +7,7 @@ Public Class ProgramTests
     Public Sub FormMainHandsItselfToCommonFile()
         Dim F As FormMain = Global.OnTpLnet.My.MyProject.Forms.FormMain
         F.Show()
-        Assert.Same(F, CommonFile.Object_Renamed)
+        Assert.Same(F, CommonFile.Owner)
     End Sub
 
 End Class
