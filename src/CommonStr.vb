@@ -101,7 +101,6 @@ Module CommonStr
     '        Ofst: 探査開始位置
 
         Dim n As Integer
-        Dim A As Integer
         Dim P As Integer
         Dim E As Integer
         Dim Bmlen As Integer
@@ -254,9 +253,7 @@ Module CommonStr
     '　返値：Num番目の括弧の中身の文字列
     '　備考：対が成立しない場合""を返す
         Dim n As Integer
-        Dim P As Integer
         Dim A As Integer
-        Dim I As Integer
         Dim J() As String
 
         J = Common.Get_Token(St, Side_A & Side_B, True, False, False, False, Lump_A, Lump_B, Ofst)
@@ -577,7 +574,6 @@ oferror:
     '　返値：取り除かれない部分
     '　Ofst : ret :取り除かれた位置
     '　FlgDel：デリミタを含んで取り除く
-        Dim A As Integer
         Dim B As Integer
         Dim C As Integer    '開始実位置
         If MesStart = "" Then
