@@ -228,12 +228,12 @@ Friend Module CommonMath
         ' Recursive calls pass True, so the bracketing pass is skipped for them.
         If FlgRef = False Then
             '部分最適化( ^ )
-            ' Cluc_Sub adds tokens, so each pass reads the list's current length.
+            ' Culc_Sub adds tokens, so each pass reads the list's current length.
             Index = 0
             Do While Index < UBound(Cal)
                 If Cal(Index) = "^" Then
-                    Cluc_Sub(Cal, Index)
-                    ' Cluc_Sub inserts "(" before the operator, which moves the operator one
+                    Culc_Sub(Cal, Index)
+                    ' Culc_Sub inserts "(" before the operator, which moves the operator one
                     ' place right. This skip keeps the loop from wrapping it again.
                     Index += 1
                 End If
@@ -244,7 +244,7 @@ Friend Module CommonMath
             Index = 0
             Do While Index < UBound(Cal)
                 If Cal(Index) = "*" Or Cal(Index) = "/" Then
-                    Cluc_Sub(Cal, Index)
+                    Culc_Sub(Cal, Index)
                     Index += 1
                 End If
                 Index += 1
@@ -303,7 +303,7 @@ Friend Module CommonMath
         Return Result
 
     End Function
-    Private Sub Cluc_Sub(ByRef Token As String(), ByVal Center As Integer)
+    Private Sub Culc_Sub(ByRef Token As String(), ByVal Center As Integer)
         '一番近い要素を一個括る
         Dim QuotLev As Int32
         ' The right side is bracketed first. Inserting "(" on the left shifts every later

@@ -24,7 +24,7 @@ Friend Module CommonSort
         Dim UsedIndex(UBound(List)) As Boolean
         Dim N As Integer
         Dim i, j As Integer
-        Dim Last, MixOrMax As Long
+        Dim Last, MinOrMax As Long
         Dim Index As Integer
         ' Any value other than UP sorts descending.
         If Dir = EnumSortDirection.UP Then
@@ -33,22 +33,22 @@ Friend Module CommonSort
             For i = 0 To UBound(List)
                 ' One past Int32.MaxValue, held as Long, so every Integer including MaxValue is
                 ' below it and each ascending pass picks an index.
-                MixOrMax = CLng(Int32.MaxValue) + 1
+                MinOrMax = CLng(Int32.MaxValue) + 1
                 For j = 0 To UBound(List)
                     ' Strict comparison keeps the first of equal values, so ties stay in original
                     ' index order.
-                    If Not UsedIndex(j) And List(j) < MixOrMax Then
+                    If Not UsedIndex(j) And List(j) < MinOrMax Then
                         Index = j
-                        MixOrMax = List(j)
+                        MinOrMax = List(j)
                     End If
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                Last = MixOrMax
+                Last = MinOrMax
                 N += 1
             Next
         Else
-            MixOrMax = CLng(Int32.MaxValue) + 1
+            MinOrMax = CLng(Int32.MaxValue) + 1
             N = 0
             For i = 0 To UBound(List)
                 ' One below Int32.MinValue, so every Integer is above it and each descending pass
@@ -62,7 +62,7 @@ Friend Module CommonSort
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                MixOrMax = Last
+                MinOrMax = Last
                 N += 1
             Next
         End If
@@ -73,7 +73,7 @@ Friend Module CommonSort
         Dim R() As Integer = Nothing
         Dim N As Integer
         Dim i, j As Integer
-        Dim Last, MixOrMax As Long
+        Dim Last, MinOrMax As Long
         Dim Index As Integer
         If IsNothing(List) Then Return Nothing
         ReDim R(UBound(List))
@@ -84,21 +84,21 @@ Friend Module CommonSort
             For i = 0 To UBound(List)
                 ' No Long lies beyond every other, so each pass starts from its first unused element.
                 Index = Array.IndexOf(UsedIndex, False)
-                MixOrMax = List(Index)
+                MinOrMax = List(Index)
                 For j = 0 To UBound(List)
                     ' As in Get_SortInteger, strict comparison keeps ties in original index order.
-                    If Not UsedIndex(j) And List(j) < MixOrMax Then
+                    If Not UsedIndex(j) And List(j) < MinOrMax Then
                         Index = j
-                        MixOrMax = List(j)
+                        MinOrMax = List(j)
                     End If
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                Last = MixOrMax
+                Last = MinOrMax
                 N += 1
             Next
         Else
-            MixOrMax = Int64.MaxValue
+            MinOrMax = Int64.MaxValue
             N = 0
             For i = 0 To UBound(List)
                 Index = Array.IndexOf(UsedIndex, False)
@@ -111,7 +111,7 @@ Friend Module CommonSort
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                MixOrMax = Last
+                MinOrMax = Last
                 N += 1
             Next
         End If
@@ -123,7 +123,7 @@ Friend Module CommonSort
         Dim UsedIndex(UBound(List)) As Boolean
         Dim N As Integer
         Dim i, j As Integer
-        Dim Last, MixOrMax As Double
+        Dim Last, MinOrMax As Double
         Dim Index As Integer
         If Dir = EnumSortDirection.UP Then
             Last = -72057594037927936.0
@@ -131,21 +131,21 @@ Friend Module CommonSort
             For i = 0 To UBound(List)
                 ' Each pass starts from its first unused element, so no value is out of reach.
                 Index = Array.IndexOf(UsedIndex, False)
-                MixOrMax = List(Index)
+                MinOrMax = List(Index)
                 For j = 0 To UBound(List)
                     ' As in Get_SortInteger, strict comparison keeps ties in original index order.
-                    If Not UsedIndex(j) And List(j) < MixOrMax Then
+                    If Not UsedIndex(j) And List(j) < MinOrMax Then
                         Index = j
-                        MixOrMax = List(j)
+                        MinOrMax = List(j)
                     End If
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                Last = MixOrMax
+                Last = MinOrMax
                 N += 1
             Next
         Else
-            MixOrMax = 72057594037927936.0
+            MinOrMax = 72057594037927936.0
             N = 0
             For i = 0 To UBound(List)
                 Index = Array.IndexOf(UsedIndex, False)
@@ -158,7 +158,7 @@ Friend Module CommonSort
                 Next
                 R(N) = Index
                 UsedIndex(Index) = True
-                MixOrMax = Last
+                MinOrMax = Last
                 N += 1
             Next
         End If
@@ -173,18 +173,18 @@ Friend Module CommonSort
         Dim UsedIndex(UBound(List)) As Boolean
         Dim N As Integer
         Dim i, j As Integer
-        Dim Last, MixOrMax As String
+        Dim Last, MinOrMax As String
         Dim Index As Integer
         If Dir = EnumSortDirection.UP Then
             N = 0
             For i = 0 To UBound(List)
-                MixOrMax = List(Array.IndexOf(UsedIndex, False))
+                MinOrMax = List(Array.IndexOf(UsedIndex, False))
                 For j = 0 To UBound(List)
                     ' Unlike the numeric versions, <= lets the last of equal strings win, so ties
                     ' come out in reverse index order.
-                    If Not UsedIndex(j) And List(j) <= MixOrMax Then
+                    If Not UsedIndex(j) And List(j) <= MinOrMax Then
                         Index = j
-                        MixOrMax = List(j)
+                        MinOrMax = List(j)
                     End If
                 Next
                 R(N) = Index
