@@ -61,10 +61,10 @@ Module ControlForm
 
     '----ウインドウの位置移動可能な範囲調整
     Public Sub Window_MoveInScreen(ByVal Obj As Form, _
-            Optional ByVal Tx As Integer = &H80000000, _
-            Optional ByVal Ty As Integer = &H80000000, _
-            Optional ByVal Tw As Integer = &H80000000, _
-            Optional ByVal Th As Integer = &H80000000)
+            Optional ByVal Tx As Integer = Integer.MinValue, _
+            Optional ByVal Ty As Integer = Integer.MinValue, _
+            Optional ByVal Tw As Integer = Integer.MinValue, _
+            Optional ByVal Th As Integer = Integer.MinValue)
         Dim SW As Integer
         Dim SH As Integer
 
@@ -76,12 +76,12 @@ Module ControlForm
         With Obj
 
             Dim MR As Rectangle '移動範囲を表す四角形領域
-            ' &H80000000 is Integer.MinValue and marks an argument as not given. Any other value,
-            ' even a negative one, is used as passed.
-            If Not Tx = &H80000000 Then MR.X = Tx Else MR.X = Obj.Left
-            If Not Ty = &H80000000 Then MR.Y = Ty Else MR.Y = Obj.Top
-            If Not Tw = &H80000000 Then MR.Width = Tw Else MR.Width = Obj.Width
-            If Not Th = &H80000000 Then MR.Height = Th Else MR.Height = Obj.Height
+            ' Integer.MinValue marks an argument as not given. Any other value, even a negative one,
+            ' is used as passed.
+            If Not Tx = Integer.MinValue Then MR.X = Tx Else MR.X = Obj.Left
+            If Not Ty = Integer.MinValue Then MR.Y = Ty Else MR.Y = Obj.Top
+            If Not Tw = Integer.MinValue Then MR.Width = Tw Else MR.Width = Obj.Width
+            If Not Th = Integer.MinValue Then MR.Height = Th Else MR.Height = Obj.Height
 
             ' With more than one entry in MultiMonitors, MaxMultiMonitorX and MaxMultiMonitorY
             ' replace the primary screen size as the movable area, whose origin is taken as 0,0.
@@ -205,7 +205,7 @@ Module ControlForm
         w = WindowsAPI.FindWindow(Cls, Nothing) 'Integer
         If Not w = 0 Then
             '子ウインドウの取得
-            h = WindowsAPI.GetWindow(w, 5) 'Integer
+            h = WindowsAPI.GetWindow(w, WindowsAPI.Const_GetWindowFlag.GW_CHILD) 'Integer
             If Not h = 0 Then
                 Get_ChildWindowHandle = h
             End If
@@ -270,7 +270,7 @@ Module ControlForm
             End If
 
             '次のウインドウ
-            i = WindowsAPI.GetWindow(i, 2)
+            i = WindowsAPI.GetWindow(i, WindowsAPI.Const_GetNextWindowFlag.GW_HWNDNEXT)
         Loop
 
         ' Nothing is returned, not an empty array, when no window matches.
