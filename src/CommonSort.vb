@@ -1,6 +1,3 @@
-Imports System.Runtime.InteropServices.Marshal
-Imports Microsoft.VisualBasic.Conversion
-
 ''' <summary>
 ''' Index sorts by repeated selection: each pass scans every unused element, so cost grows with the
 ''' square of the list length.

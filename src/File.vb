@@ -784,8 +784,6 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 			'CR・LF・IndentTabの取り除き, Trim
 			wToken = CommonStr.Get_Trim(wBuf)
 
-            wBuf.Trim()
-
             ' Redimming to the current depth drops the names of deeper levels, so Join builds the
             ' path down to this entry only.
             ReDim Preserve Line(wInt)
@@ -865,7 +863,7 @@ Public Sub MakeFolder(ByRef fl As String)
     MkDir(fl)
     On Error GoTo 0
     If TellMakeFolder = True Then
-        MsgBox("「 " & fl & " 」フォルダを作成しました。", CType(MsgBoxStyle.Information, MsgBoxStyle))
+        MsgBox("「 " & fl & " 」フォルダを作成しました。", MsgBoxStyle.Information)
     End If
     Exit Sub
 
@@ -898,7 +896,7 @@ ErrorCheck:
 		MkDir(fl)
 
 		If TellMakeFolder = True Then
-			MsgBox("「 " & fl & " 」フォルダを作成しました。", CType(MsgBoxStyle.Information, MsgBoxStyle))
+			MsgBox("「 " & fl & " 」フォルダを作成しました。", MsgBoxStyle.Information)
 		End If
 
 		On Error GoTo 0
