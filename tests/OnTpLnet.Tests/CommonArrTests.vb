@@ -1,6 +1,6 @@
 Public Class CommonArrTests
 
-    ' Job 1: every typed append reaches the caller's list, a Nothing list included.
+    ' Every typed append reaches the caller's list, a Nothing list included.
     <Fact>
     Public Sub AppendsToTypedLists()
         Dim B() As Boolean = Nothing : CommonArr.AddBool(B, True) : CommonArr.AddBool(B, False)
@@ -33,7 +33,6 @@ Public Class CommonArrTests
         Assert.Equal(New Long() {9, 8}, L)
     End Sub
 
-    ' Job 2
     <Fact>
     Public Sub AppendsToDelimitedText()
         Assert.Equal("a,b,c", CommonArr.AddText("a,b", "c"))
@@ -41,7 +40,7 @@ Public Class CommonArrTests
         Assert.Equal("a;c", CommonArr.AddText("a", "c", ";"))
     End Sub
 
-    ' Job 3: insert at a position; a position past the end appends, and a Nothing list starts.
+    ' Insert at a position; a position past the end appends, and a Nothing list starts.
     <Fact>
     Public Sub InsertsAtPosition()
         Dim S() As String = {"a", "c"}
@@ -58,13 +57,12 @@ Public Class CommonArrTests
         Assert.Equal(New Boolean() {True, False}, B)
     End Sub
 
-    ' Job 4
     <Fact>
     Public Sub ClipsRange()
         Assert.Equal(New String() {"c", "d", "e"}, CommonArr.ClipStr({"a", "b", "c", "d", "e", "f"}, 2, 4))
     End Sub
 
-    ' Job 5: deleting by index, range and content reaches the caller; the last one leaves Nothing.
+    ' Deleting by index, range and content reaches the caller; the last one leaves Nothing.
     <Fact>
     Public Sub DeletesByIndexRangeAndContent()
         Dim B() As Boolean = {True, False, True} : CommonArr.DelBool(B, 0)
@@ -97,7 +95,6 @@ Public Class CommonArrTests
         Assert.Null(Cs)
     End Sub
 
-    ' Job 6
     <Fact>
     Public Sub FindsInListsAndText()
         Assert.Equal(1L, CommonArr.HaveBool({True, False}, False))
@@ -112,7 +109,6 @@ Public Class CommonArrTests
         Assert.Equal(1L, CommonArr.HaveTextWild("a;bc", "b*", ";"))
     End Sub
 
-    ' Job 7
     <Fact>
     Public Sub EvaluatesMembershipLogic()
         Assert.True(CommonArr.HaveStrLogic({"a", "c"}, "(a|b)&c"))

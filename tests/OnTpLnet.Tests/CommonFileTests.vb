@@ -11,7 +11,6 @@ Public Class CommonFileTests
         Directory.CreateDirectory(Dir)
     End Sub
 
-    ' Job 45
     <Fact>
     Public Sub PicksFolder()
         AcceptNextDialog()
@@ -20,7 +19,7 @@ Public Class CommonFileTests
         Assert.Equal("C:\Windows", Picked)
     End Sub
 
-    ' Job 46: on a file and on a folder.
+    ' On a file and on a folder.
     <Fact>
     Public Sub CopiesMovesRenamesAndDeletes()
         File.WriteAllText(Dir & "/a.txt", "A")
@@ -39,7 +38,6 @@ Public Class CommonFileTests
         Assert.Equal({Dir & "/sub"}, Directory.GetFileSystemEntries(Dir))
     End Sub
 
-    ' Job 47
     <Fact>
     Public Sub FindsSystemAndSpecialFolders()
         Dim Tmp As String = Environment.GetEnvironmentVariable("TMPDIR")
@@ -54,7 +52,6 @@ Public Class CommonFileTests
         Assert.Equal("", CommonFile.SystemFolder(CommonFile.ENUM_SPECIAL_FOLDER.CSIDL_FAVORITES))
     End Sub
 
-    ' Job 48
     <Fact>
     Public Sub SplitsFileNames()
         CommonFile.Full = "C:\dir.x\sub\name.tar.gz"
@@ -75,7 +72,7 @@ Public Class CommonFileTests
         Assert.Equal(Global.OnTpLnet.My.Application.Info.DirectoryPath, CommonFile.PathApp)
     End Sub
 
-    ' Job 49: a failed open shows its message and gives -1.
+    ' A failed open shows its message and gives -1.
     <Fact>
     Public Sub OpensForReadWriteAndAppend()
         Assert.True(CommonFile.File_OpenWrite(Dir & "\w.txt", CommonFile.ENUM_FILE_TYPE.FILE_TYPE_TEXT) > 0)
@@ -88,7 +85,6 @@ Public Class CommonFileTests
         Assert.Equal(-1, CommonFile.File_OpenAppend(Dir & "\a.txt"))
     End Sub
 
-    ' Job 50
     <Fact>
     Public Sub ReadsWholeFiles()
         File.WriteAllText(Dir & "/t.txt", "head" & vbLf & "a" & vbLf & vbLf & "//c" & vbLf & "b" & vbLf)
@@ -102,7 +98,7 @@ Public Class CommonFileTests
         Assert.Equal("", CommonFile.File_OpenReadString(Dir & "\missing.txt"))
     End Sub
 
-    ' Job 51: [column, row]; quotes keep a delimiter only without FlgRpd.
+    ' [column, row]; quotes keep a delimiter only without FlgRpd.
     <Fact>
     Public Sub ReadsCsv()
         File.WriteAllText(Dir & "/c.csv", "a,""b,c"",," & vbLf & ",x" & vbLf)
@@ -112,7 +108,6 @@ Public Class CommonFileTests
         Assert.Equal({"a", """b", "c""", "", "", "x"}, {R(0, 0), R(1, 0), R(2, 0), R(3, 0), R(0, 1), R(1, 1)})
     End Sub
 
-    ' Job 52
     <Fact>
     Public Sub WritesTextAndEmptyFiles()
         File.WriteAllText(Dir & "/n.txt", "old")
@@ -125,7 +120,7 @@ Public Class CommonFileTests
         CommonFile.File_OpenWriteString(Dir & "\missing\s.txt", "text")
     End Sub
 
-    ' Job 53: folders for parents, files for leaves, numbered names, a circled suffix for a repeat.
+    ' Folders for parents, files for leaves, numbered names, a circled suffix for a repeat.
     <Fact>
     Public Sub BuildsFolderTreeFromOutline()
         File.WriteAllText(Dir & "/o.txt", "Top" & vbLf & vbTab & "A:B" & vbLf & vbTab & vbTab & "Leaf" & vbLf &
@@ -151,14 +146,13 @@ Public Class CommonFileTests
         Assert.Empty(Directory.GetFileSystemEntries(Dir & "/root"))
     End Sub
 
-    ' Job 54
     <Fact>
     Public Sub MakesFolderWithParents()
         CommonFile.MakeFolder(Dir & "\p\q\r")
         Assert.True(Directory.Exists(Dir & "/p/q/r"))
     End Sub
 
-    ' Job 55: the log sits in DataPath; LogDisp opens it in the viewer.
+    ' The log sits in DataPath; LogDisp opens it in the viewer.
     <Fact>
     Public Sub KeepsAndShowsLog()
         Dim Log As String = Global.OnTpLnet.Common.DataPath & "/ログ.Log"
@@ -180,7 +174,6 @@ Public Class CommonFileTests
         Assert.False(File.Exists(Log))
     End Sub
 
-    ' Job 56
     <Fact>
     Public Sub ListsFiles()
         Directory.CreateDirectory(Dir & "/s1/s2")

@@ -1,6 +1,5 @@
 Public Class CommonMathTests
 
-    ' Job 8
     <Fact>
     Public Sub EvaluatesLogicExpressions()
         Assert.True(CommonMath.Compare("(T|F)&!F"))
@@ -26,7 +25,6 @@ Public Class CommonMathTests
         Assert.False(CommonMath.CompareErrorCheck("|F", False))
     End Sub
 
-    ' Job 9
     <Fact>
     Public Sub JudgesRelationalExpressions()
         Assert.True(CommonMath.Judge("1<2&3>2"))
@@ -45,7 +43,7 @@ Public Class CommonMathTests
         Assert.True(CommonMath.Judge("""9"">""10""", True))
     End Sub
 
-    ' Job 10: precedence and brackets.
+    ' Precedence and brackets.
     <Fact>
     Public Sub CalculatesWithPrecedence()
         Assert.Equal(14.0, CommonMath.Culc("2+3*4"))
@@ -57,7 +55,7 @@ Public Class CommonMathTests
         Assert.Equal(21.0, CommonMath.Culc("((1+2)*(3+4))"))
     End Sub
 
-    ' Job 11: ties keep the first index; the thresholds come back ByRef.
+    ' Ties keep the first index; the thresholds come back ByRef.
     <Fact>
     Public Sub FindsMaxAndMinIndex()
         Assert.Equal(1, CommonMath.Get_MaxInt({1, 9, 9}))
@@ -74,7 +72,6 @@ Public Class CommonMathTests
         Assert.Equal(1, CommonMath.Get_MaxDbl({3.0, 4.0}))
     End Sub
 
-    ' Job 12
     <Fact>
     Public Sub ClampsIntoRange()
         Assert.Equal(10, CommonMath.Get_InScopeInt(5, 10, 20))

@@ -1,6 +1,6 @@
 Public Class CommonSortTests
 
-    ' Job 13: index sorts; numeric ties keep their order, string ties come out reversed.
+    ' Index sorts; numeric ties keep their order, string ties come out reversed.
     <Fact>
     Public Sub SortsIndexes()
         Dim UP = CommonSort.EnumSortDirection.UP, DN = CommonSort.EnumSortDirection.DOWN
@@ -18,7 +18,6 @@ Public Class CommonSortTests
         Assert.Null(CommonSort.Get_SortInteger(Nothing, UP))
     End Sub
 
-    ' Job 14
     <Fact>
     Public Sub SortsStrings()
         Assert.Equal(New String() {"a", "b", "c"}, CommonSort.Sort_String({"b", "c", "a"}, CommonSort.EnumSortDirection.UP))

@@ -1,12 +1,10 @@
 Public Class CommonStrTests
 
-    ' Job 15
     <Fact>
     Public Sub TrimsSpacesAndTabs()
         Assert.Equal("a b", CommonStr.Get_Trim(" " & vbTab & vbTab & "a b" & vbTab & " "))
     End Sub
 
-    ' Job 16
     <Fact>
     Public Sub StripsComments()
         Assert.Equal("a  c ", CommonStr.StrExcludeComment("a /* b */ c // d"))
@@ -19,7 +17,6 @@ Public Class CommonStrTests
         Assert.Equal(0L, Remain)
     End Sub
 
-    ' Job 17
     <Fact>
     Public Sub StripsOuterDoubleQuotes()
         Assert.Equal("a""b", CommonStr.StrExcludeDblQuart("""a""""b"""))
@@ -27,7 +24,6 @@ Public Class CommonStrTests
         Assert.Equal("", CommonStr.StrExcludeDblQuart(""))
     End Sub
 
-    ' Job 18
     <Fact>
     Public Sub RemovesBracketedParts()
         Assert.Equal("a（b）ce", CommonStr.StrExcludeEnclose("a（b）c（d）e", , , 1))
@@ -41,7 +37,6 @@ Public Class CommonStrTests
         Assert.Equal("ace", CommonStr.StrExcludeEncloseRev("a（b）c（d）e"))
     End Sub
 
-    ' Job 19
     <Fact>
     Public Sub GetsBracketedContent()
         Assert.Equal("d", CommonStr.Get_StrEnclose("a（b）c（d）e", , , 1))
@@ -53,7 +48,7 @@ Public Class CommonStrTests
         Assert.Equal("b", CommonStr.Get_StrEncloseRev("a（b）c（d）e", , , 1))
     End Sub
 
-    ' Job 20: forward, backward, quotes, and no partner (0).
+    ' Forward, backward, quotes, and no partner (0).
     <Fact>
     Public Sub FindsMatchingBracket()
         Assert.Equal(8L, CommonStr.Find_PairParenthesis("a(b(c)d)e", 2))
@@ -65,7 +60,6 @@ Public Class CommonStrTests
         Assert.Equal(0L, CommonStr.Find_PairParenthesis("abc", 2))
     End Sub
 
-    ' Job 21
     <Fact>
     Public Sub ErasesAndReplacesSeveralStrings()
         Assert.Equal("", CommonStr.StrErase("abc", "b,ac"))
@@ -75,7 +69,6 @@ Public Class CommonStrTests
         Assert.Equal("d", CommonStr.Banishies("abcd", "ab;c", ";"))
     End Sub
 
-    ' Job 22
     <Fact>
     Public Sub CutsAndInserts()
         Assert.Equal("aef", CommonStr.StrCut("abcdef", 2, 4))
@@ -85,7 +78,7 @@ Public Class CommonStrTests
         Assert.Equal("abcX", CommonStr.StrIns("abc", "X", 4))
     End Sub
 
-    ' Job 23: the offset moves past what was taken.
+    ' The offset moves past what was taken.
     <Fact>
     Public Sub WorksBetweenMarkers()
         Dim Ofst As Integer = 1
@@ -118,7 +111,7 @@ Public Class CommonStrTests
         Assert.Equal("a[X]b[c]", CommonStr.MidTokenReplace(Ofst, "a[]b[c]", "X", "[", "]"))
     End Sub
 
-    ' Job 24: lines of LimitTurn characters; kinsoku characters are pulled onto the line before.
+    ' Lines of LimitTurn characters; kinsoku characters are pulled onto the line before.
     ' File numbers belong to the assembly that opens them, and the program offers no close for
     ' this one, so the line counts are what the test reads.
     <Fact>
@@ -131,7 +124,6 @@ Public Class CommonStrTests
         Assert.Equal(1L, CommonStr.PrintSplit(N, ""))
     End Sub
 
-    ' Job 25
     <Fact>
     Public Sub TellsCharacterKinds()
         Assert.Equal(CommonStr.EnumMojiType.HIRAGANA, CommonStr.Check_MojiType("あ"))
@@ -148,7 +140,6 @@ Public Class CommonStrTests
         Assert.Equal(" 1 2", CommonStr.ExtractChrType("a1あ2", CommonStr.EnumMojiType.HALF_NUMBER, True))
     End Sub
 
-    ' Job 26
     <Fact>
     Public Sub ConvertsTextToInteger()
         Assert.Equal(42, CommonStr.CorrectNumeric("42"))

@@ -3,7 +3,6 @@ Imports System.Net
 
 Public Class ControlDialogTests
 
-    ' Job 27
     <Fact>
     Public Sub SetsUpBrowser()
         Dim W As New WebBrowser With {.AllowWebBrowserDrop = True}
@@ -12,7 +11,7 @@ Public Class ControlDialogTests
         Assert.True(W.ScriptErrorsSuppressed)
     End Sub
 
-    ' Job 28: the body of a page given as text, then of a file navigated to.
+    ' The body of a page given as text, then of a file navigated to.
     <Fact>
     Public Sub WaitsForPageAndReturnsBody()
         Dim W As New WebBrowser
@@ -25,7 +24,7 @@ Public Class ControlDialogTests
         File.Delete(FileName)
     End Sub
 
-    ' Job 29: the flags one by one, the default "*.*", and a page with no link.
+    ' The flags one by one, the default "*.*", and a page with no link.
     <Fact>
     Public Sub GetsLinks()
         Dim Html As String = "<a href=""b.txt#top"">B</a> <a href=""../up/a.html"">A</a> <a href=""c.css"">C</a>" &
@@ -45,7 +44,7 @@ Public Class ControlDialogTests
         Assert.Null(ControlDialog.WebBrowser_GetLinks("<p>no link</p>"))
     End Sub
 
-    ' Job 30: the first element with a matching tag; no tag gives 0, no match -1.
+    ' The first element with a matching tag; no tag gives 0, no match -1.
     <Fact>
     Public Sub FindsItemByTag()
         Dim W As New WebBrowser
@@ -57,7 +56,6 @@ Public Class ControlDialogTests
         Assert.Equal(-1L, ControlDialog.WebBrowser_GetItem(W, "TABLE"))
     End Sub
 
-    ' Job 31
     <Fact>
     Public Sub ConvertsHtmlSpecialCharacters()
         Dim Plain As String = "a<b> & ""c"" 'd' (C)"
@@ -67,7 +65,7 @@ Public Class ControlDialogTests
         Assert.Equal("&lt;b&gt;", ControlDialog.Convert_HTMLSpecialChar("&amp;lt;b&amp;gt;"))
     End Sub
 
-    ' Job 32: nested tags and <br> inside, attributes out through Pull, no closing tag.
+    ' Nested tags and <br> inside, attributes out through Pull, no closing tag.
     <Fact>
     Public Sub GetsHtmlTagContent()
         Dim Html As String = "x<div id=""d"">a<div>b</div><br>c</div><p>open"
@@ -77,7 +75,7 @@ Public Class ControlDialogTests
         Assert.Equal("", ControlDialog.HtmlTagGet(Html, 1, "p"))
     End Sub
 
-    ' Job 33: with and without attributes, by Idx, resuming at Ofs, attributes out through Pull.
+    ' With and without attributes, by Idx, resuming at Ofs, attributes out through Pull.
     <Fact>
     Public Sub GetsXmlTagContent()
         Dim Xml As String = "<r><i>A</i><i k=""1"">B</i><i>C</i></r>"
@@ -93,7 +91,7 @@ Public Class ControlDialogTests
         Assert.Equal("k=""1""", Pull)
     End Sub
 
-    ' Job 34: from a server on 127.0.0.1 that the test starts; a port with no server fails.
+    ' From a server on 127.0.0.1 that the test starts; a port with no server fails.
     <Fact>
     Public Sub DownloadsBytesAndText()
         Dim Port As Integer = New Random().Next(20000, 40000)

@@ -9,7 +9,7 @@ Public Class ControlFormTests
         Return F
     End Function
 
-    ' Job 35: percentages of the screen, -1 keeps a value, FlgDsp False hides.
+    ' Percentages of the screen, -1 keeps a value, FlgDsp False hides.
     <Fact>
     Public Sub ResizesByScreenRatio()
         Dim F As Form = NewForm("ratio")
@@ -22,7 +22,7 @@ Public Class ControlFormTests
         F.Close()
     End Sub
 
-    ' Job 36: off the right and bottom comes back; two monitors widen the area.
+    ' Off the right and bottom comes back; two monitors widen the area.
     <Fact>
     Public Sub MovesIntoScreen()
         Dim F As Form = NewForm("move")
@@ -37,7 +37,6 @@ Public Class ControlFormTests
         F.Close()
     End Sub
 
-    ' Job 37
     <Fact>
     Public Sub ShadesDownToBarsAndBack()
         Dim F As Form = NewForm("shade")
@@ -53,7 +52,7 @@ Public Class ControlFormTests
         F.Close()
     End Sub
 
-    ' Job 38: raised above the others and marked, then released.
+    ' Raised above the others and marked, then released.
     <Fact>
     Public Sub KeepsWindowOnTop()
         Dim F As Form = NewForm("topmost")
@@ -73,7 +72,6 @@ Public Class ControlFormTests
         P.WaitForExit()
     End Function
 
-    ' Job 39
     <Fact>
     Public Sub ClosesWindowByTitle()
         Dim F As Form = NewForm("close me")
@@ -89,7 +87,6 @@ Public Class ControlFormTests
         Assert.False(ControlForm.Window_Close("no window has this title"))
     End Sub
 
-    ' Job 40
     <Fact>
     Public Sub GetsClassByTitle()
         MakeWindow(0, "OnTpClassed", "classed")
@@ -99,7 +96,7 @@ Public Class ControlFormTests
         Assert.Equal("", ControlForm.Get_WindowClass("no window has this title"))
     End Sub
 
-    ' Job 41: the top child first, then down the stacking order; a window without children gives {0}.
+    ' The top child first, then down the stacking order; a window without children gives {0}.
     <Fact>
     Public Sub ListsChildWindows()
         Dim Top As Integer = MakeWindow(0, "OnTpParent")
@@ -110,7 +107,6 @@ Public Class ControlFormTests
         Assert.Equal(1L, ControlForm.EnumChildProc(A))
     End Sub
 
-    ' Job 42
     <Fact>
     Public Sub ListsWindowsByWildcards()
         Dim X1 As Integer = MakeWindow(0, "OnTpListA", "one x")
@@ -125,7 +121,6 @@ Public Class ControlFormTests
         Assert.Null(ControlForm.FindWindowList("NoSuchClass"))
     End Sub
 
-    ' Job 43
     <Fact>
     Public Sub GetsClassAndTitleOfHandle()
         Dim W As Integer = MakeWindow(0, "OnTpNamed", "名前付き")
@@ -133,7 +128,7 @@ Public Class ControlFormTests
         Assert.Equal("名前付き", ControlForm.MyGetWindowText(W))
     End Sub
 
-    ' Job 44: "(n)" picks the n-th child of that class, from 0.
+    ' "(n)" picks the n-th child of that class, from 0.
     <Fact>
     Public Sub FindsWindowByClassPath()
         Dim Top As Integer = MakeWindow(0, "OnTpPath")

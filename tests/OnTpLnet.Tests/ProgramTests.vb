@@ -2,7 +2,7 @@
 
 Public Class ProgramTests
 
-    ' Job 0: FormMain loads and hands itself to CommonFile as the owner window.
+    ' FormMain loads and hands itself to CommonFile as the owner window.
     <Fact>
     Public Sub FormMainHandsItselfToCommonFile()
         Dim F As FormMain = Global.OnTpLnet.My.MyProject.Forms.FormMain
