@@ -109,28 +109,28 @@ Friend Module CommonMath
                                         ' Numbers are compared as Single, so large values can
                                         ' collapse: 16777217 and 16777216 both become
                                         ' 16777216, and "=" yields T.
-                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) <= CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) <= CType(Tkn(IndexTkn), Single), "T", "F"))
                                         ' Continue For is needed here. Without it, the
                                         ' trailing "=" of "<=" or ">=" would be judged again
                                         ' below as a plain "=" against the wrong left side.
                                         Continue For
                                     Case ">="
-                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) >= CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) >= CType(Tkn(IndexTkn), Single), "T", "F"))
                                         Continue For
                                     Case "<>"
-                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) <> CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 3), Single) <> CType(Tkn(IndexTkn), Single), "T", "F"))
                                         Continue For
                                 End Select
                             Else
                                 Select Case s3
                                     Case "<="
-                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) <= Tkn(IndexTkn), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) <= Tkn(IndexTkn), "T", "F"))
                                         Continue For
                                     Case ">="
-                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) >= Tkn(IndexTkn), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) >= Tkn(IndexTkn), "T", "F"))
                                         Continue For
                                     Case "<>"
-                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) <> Tkn(IndexTkn), "T", "F").ToString)
+                                        AddStr(NewTkn, IIf(Tkn(IndexTkn - 3) <> Tkn(IndexTkn), "T", "F"))
                                         Continue For
                                 End Select
                             End If
@@ -138,20 +138,20 @@ Friend Module CommonMath
                         If IsNumeric(Tkn(IndexTkn - 2)) And IsNumeric(Tkn(IndexTkn)) And FlgQ(IndexTkn - 2) = False And FlgQ(IndexTkn) = False Then
                             Select Case Tkn(IndexTkn - 1)
                                 Case "<"
-                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) < CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) < CType(Tkn(IndexTkn), Single), "T", "F"))
                                 Case ">"
-                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) > CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) > CType(Tkn(IndexTkn), Single), "T", "F"))
                                 Case "="
-                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) = CType(Tkn(IndexTkn), Single), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(CType(Tkn(IndexTkn - 2), Single) = CType(Tkn(IndexTkn), Single), "T", "F"))
                             End Select
                         Else
                             Select Case Tkn(IndexTkn - 1)
                                 Case "<"
-                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) < Tkn(IndexTkn), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) < Tkn(IndexTkn), "T", "F"))
                                 Case ">"
-                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) > Tkn(IndexTkn), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) > Tkn(IndexTkn), "T", "F"))
                                 Case "="
-                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) = Tkn(IndexTkn), "T", "F").ToString)
+                                    AddStr(NewTkn, IIf(Tkn(IndexTkn - 2) = Tkn(IndexTkn), "T", "F"))
                             End Select
                         End If
                     End If

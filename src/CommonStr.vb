@@ -407,7 +407,7 @@ oferror:
        ' LimitTurn must be positive, because zero never advances N.
        Do While N <= Len(St)
            ' When FlgNxt is False, only the first line goes without Indent.
-           Z = CStr(IIf(N <> 1 Or FlgNxt, Indent, "")) & Mid(St, N, LimitTurn)
+           Z = IIf(N <> 1 Or FlgNxt, Indent, "") & Mid(St, N, LimitTurn)
            N = N + LimitTurn
            ' Characters that may not start a line are pulled onto the current one, so a line can
            ' exceed LimitTurn. With LimitTurn 3, "あいう。え" prints "あいう。" and "え".
@@ -583,7 +583,7 @@ oferror:
             ' apart from an empty result.
             Ofst = InStr(Ofst, Txt, MesStart)
             If Ofst = 0 Then CutToken = "" : Exit Function
-            C = Ofst + CInt(IIf(FlgDel, 0, Len(MesStart)))
+            C = Ofst + IIf(FlgDel, 0, Len(MesStart))
         End If
 
         If MesFinal = "" Then
@@ -591,7 +591,7 @@ oferror:
         Else
             B = InStr(Ofst + Len(MesStart), Txt, MesFinal)
             If B = 0 Then CutToken = "" : Exit Function
-            B = B + CInt(IIf(FlgDel, Len(MesFinal), 0))
+            B = B + IIf(FlgDel, Len(MesFinal), 0)
         End If
 
         ' For "a[bc]d" with "[" and "]", this gives "a[]d" and Ofst 3. With FlgDel it gives "ad"

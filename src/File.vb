@@ -822,7 +822,7 @@ Public Sub MakeFolderAuto(ByRef FileName As String, ByRef RootFolder As String)
 
             ' The duplicate check runs before the number prefix is added. Number starts at 0, so
             ' entries become "Name", "1 Name", "2 Name" and so on.
-            wToken = CStr(IIf(Number <> 0, Trim(CStr(Number)) & " ", "")) & wToken
+            wToken = IIf(Number <> 0, Trim(CStr(Number)) & " ", "") & wToken
 
             Line(wInt) = wToken
 
@@ -975,7 +975,7 @@ Public Function GetFileList(ByVal Folder As String, _
 
 			' Otherwise every match is kept, including folders if Attr allows them.
 			If (Attr <> FileAttribute.Directory) Or (GetAttr(Folder & "\" & wStr) And FileAttribute.Directory) = FileAttribute.Directory Then 'dirではすでにdir属性があるかを判定するだけでディレクトリの取得はできない
-				CommonArr.AddStr(ret, CStr(IIf(FlgPath = True, Folder & "\", "")) & wStr)
+				CommonArr.AddStr(ret, IIf(FlgPath = True, Folder & "\", "") & wStr)
 			End If
 
 		End If
