@@ -16,7 +16,7 @@ Module Common
         Dim Words() As String = Split(List, ",")
         InString = 0
         For ii As Integer = 0 To UBound(Words)
-            Dim P As Integer = InStr(Start, Txt, Words(ii), CType(Compare, CompareMethod))
+            Dim P As Integer = InStr(Start, Txt, Words(ii), Compare)
             If P <> 0 And (InString = 0 Or P < InString) Then
                 InString = P
                 Index = ii
