@@ -219,7 +219,6 @@ Public Sub File_Delete(ByRef file_a As String, Optional ByRef Flags As ENUM_FILE
 
 	ret = SHFileOperation(op)
 	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pfrom)
-	System.Runtime.InteropServices.Marshal.FreeCoTaskMem(op.pto)
 
 End Sub
 
